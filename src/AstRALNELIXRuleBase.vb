@@ -20,7 +20,7 @@ Public Class AstRALNELIXRuleBase
     ''' </summary>
     Private m_EavesTieCleats(3) As AstSTEELAUTOMATIONLib.StraightBeam
     Private m_RidgeTieCleats(3) As AstSTEELAUTOMATIONLib.StraightBeam
-    Default Friend Property EavesTieCleats(ByVal CurrentRow As Integer) As AstSTEELAUTOMATIONLib.StraightBeam
+    Friend Property EavesTieCleats(ByVal CurrentRow As Integer) As AstSTEELAUTOMATIONLib.StraightBeam
         Get
             Return m_EavesTieCleats(CurrentRow)
         End Get
