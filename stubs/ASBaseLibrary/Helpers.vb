@@ -116,7 +116,7 @@ Namespace ASBaseLibrary
 
         ''' <summary>
         ''' Nx by Ny square holes of Width by Height in Member, Dx and Dy apart along the X and Y
-        ''' axes of HoleCS, the first at its origin.
+        ''' axes of HoleCS, centred on its origin as a hole pattern is.
         ''' </summary>
         Public Function CreateRectangularHoles(ByVal Member As StraightBeam, ByVal HoleCS As CS3d, ByVal Width As Double, ByVal Height As Double, ByVal Nx As Integer, ByVal Ny As Integer, ByVal Dx As Double, ByVal Dy As Double) As AstObjectsArr
             Dim Result As New AstObjectsArr
@@ -124,7 +124,7 @@ Namespace ASBaseLibrary
                 For Row As Integer = 0 To Ny - 1
                     Dim At As New CS3d
                     At.Matrix3d = HoleCS.Matrix3d
-                    At.TranslateCS(ConstructVector3d(Column * Dx, Row * Dy, 0))
+                    At.TranslateCS(ConstructVector3d((Column - (Nx - 1) / 2) * Dx, (Row - (Ny - 1) / 2) * Dy, 0))
                     Result.Add(Member.CreateHolePattern(ConstructRole("Hole", eClassType.HoleRole), eHoleType.kRectangular, ePatternArranger.kRectangular, Math.Max(Width, Height), eBeamEnd.kBeamStart, At))
                 Next
             Next

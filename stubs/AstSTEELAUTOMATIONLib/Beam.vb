@@ -174,12 +174,13 @@ Namespace AstSTEELAUTOMATIONLib
 
         ''' <summary>
         ''' The offset of a reference point of the section from the section centre, in the beam's
-        ''' own Y and Z: the points 0 to 8 of the bounding box, row by row from the upper left.
+        ''' own Y and Z: the points 0 to 8 of the bounding box, row by row from the upper left. A
+        ''' mirrored profile has its left on the other side.
         ''' </summary>
         Private Sub Offset(ByVal RefAxis As eProfRefAxis, ByRef OffsetY As Double, ByRef OffsetZ As Double)
             If RefAxis = eProfRefAxis.kSysSys Then RefAxis = m_RefAxis
             Dim Index As Integer = RefAxis
-            OffsetY = ((Index Mod 3) - 1) * m_Profile.Width / 2
+            OffsetY = ((Index Mod 3) - 1) * m_Profile.Width / 2 * If(Mirrored, -1, 1)
             OffsetZ = (1 - (Index \ 3)) * m_Profile.Depth / 2
         End Sub
 
@@ -345,6 +346,11 @@ Namespace AstSTEELAUTOMATIONLib
         Private Function AddFeature(Of T As AstObject)(ByVal Feature As T) As T
             Features.Add(Feature)
             Return Feature
+        End Function
+
+        Public Overrides Function RoleName() As String
+            If m_Role Is Nothing Then Return m_Profile.RunName & "#" & m_Id
+            Return MyBase.RoleName()
         End Function
 
         Public Overrides Function ToString() As String

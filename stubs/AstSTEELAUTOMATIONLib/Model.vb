@@ -28,7 +28,8 @@ Namespace AstSTEELAUTOMATIONLib
             Return "(" & Fmt(Point.x) & ", " & Fmt(Point.y) & ", " & Fmt(Point.z) & ")"
         End Function
 
-        Protected Function RoleName() As String
+        ''' <summary>The role's name, or for an object without a role how the model names it.</summary>
+        Public Overridable Function RoleName() As String
             If m_Role Is Nothing Then Return "-"
             Return m_Role.Name
         End Function

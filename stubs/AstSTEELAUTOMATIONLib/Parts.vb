@@ -32,7 +32,7 @@ Namespace AstSTEELAUTOMATIONLib
             Dim Result As New List(Of String)
             For Each Item As Object In Objects
                 Dim Part As AstObject = TryCast(Item, AstObject)
-                If Part IsNot Nothing AndAlso Part.Role IsNot Nothing Then Result.Add(Part.Role.Name)
+                If Part IsNot Nothing Then Result.Add(Part.RoleName())
             Next
             Return String.Join(", ", Result)
         End Function
@@ -80,6 +80,7 @@ Namespace AstSTEELAUTOMATIONLib
         End Function
     End Class
 
+    ''' <summary>A pattern of holes, Nx by Ny, Dx and Dy apart, centred on its coordinate system.</summary>
     Public Class Hole
         Inherits PlacedObject
 
@@ -106,7 +107,7 @@ Namespace AstSTEELAUTOMATIONLib
 
         Public Overrides Function ToString() As String
             Return "Holes " & If(m_HoleType = eHoleType.kRectangular, "square ", "round ") & Fmt(m_Diameter) & " " &
-                m_Nx & "x" & m_Ny & " pitch " & Fmt(m_Dx) & " x " & Fmt(m_Dy) & " in " & m_Member.Role?.Name & Placement()
+                m_Nx & "x" & m_Ny & " pitch " & Fmt(m_Dx) & " x " & Fmt(m_Dy) & " in " & m_Member.RoleName() & Placement()
         End Function
     End Class
 
@@ -245,7 +246,7 @@ Namespace AstSTEELAUTOMATIONLib
             For Each Vertex As Point3d In m_Contour
                 Points.Add(Fmt(Vertex))
             Next
-            Return "Notch of " & m_Beam.Role?.Name & " at " & If(m_End = eBeamEnd.kBeamEnd, "end", "start") & " contour " & String.Join(" ", Points)
+            Return "Notch of " & m_Beam.RoleName() & " at " & If(m_End = eBeamEnd.kBeamEnd, "end", "start") & " contour " & String.Join(" ", Points)
         End Function
     End Class
 End Namespace
