@@ -1,3 +1,6 @@
+' The tests show forms, which WinForms runs one at a time.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
 Public Class ASMessageBoxTests
 
     ''' <summary>

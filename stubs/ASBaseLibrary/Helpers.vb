@@ -9,12 +9,13 @@ Namespace ASBaseLibrary
 
     Public Module GeneralHelpers
 
-        ''' <summary>Texts of the AstorRules string table, by id.</summary>
+        ''' <summary>Texts of the AstorRules string table, by id; an unknown id has no text.</summary>
         Public Class DatabaseUtilities
             Public Shared Function GetGUIString(ByVal Id As Integer) As String
                 Dim Strings As New OdbcTable
                 Strings.SetCurrent(AddAstorRulesDSNToTableName("Strings"))
-                Strings.SetCurrentKey(Id)
+                Strings.AddSearchCriteria(0, Id)
+                If Strings.Search() < 0 Then Return ""
                 Return CStr(Strings.GetAt(1))
             End Function
 
