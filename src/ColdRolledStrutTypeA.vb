@@ -297,9 +297,12 @@ Friend Class ColdRolledStrutTypeA
     ''' with the holes Member needs. Nothing is made when Member has neither strut. The bolt line
     ''' is half a hole pitch to the stagger side of SettingOut plus StrutOffsetAlongX; further bolt
     ''' columns go towards the setting-out. The new strut is handed back (Nothing when none), and
-    ''' every part goes to the rule's ResultObjects.
+    ''' every part goes to the rule's ResultObjects. IsDiagonalBraceLevel, OffsetSide, Reserved and
+    ''' IsEndStrut change nothing: a brace end under the bolts comes in through the rule's bolt
+    ''' grips, an eaves or ridge tie has its own cleat and bolts, and a member with no next one
+    ''' only closes the strut from below.
     ''' </summary>
-    Friend Shared Sub CreateStrut(ByVal SettingOut As Double, ByVal Member As StraightBeam, ByVal NextMember As StraightBeam, ByVal SystemCS As CS3d, ByVal HasNextMember As Boolean, ByVal LevelIndex As Integer, ByVal IsBraceLevel As Boolean, ByRef Strut As StraightBeam, ByVal PreviousStrut As StraightBeam, ByVal StaggerPosition As Integer, ByVal RowIndex As Integer, ByVal OffsetSide As String, ByVal IsUnused As Boolean, ByVal IsEndStrut As Boolean)
+    Friend Shared Sub CreateStrut(ByVal SettingOut As Double, ByVal Member As StraightBeam, ByVal NextMember As StraightBeam, ByVal SystemCS As CS3d, ByVal HasNextMember As Boolean, ByVal LevelIndex As Integer, ByVal IsDiagonalBraceLevel As Boolean, ByRef Strut As StraightBeam, ByVal PreviousStrut As StraightBeam, ByVal StaggerPosition As Integer, ByVal RowIndex As Integer, ByVal OffsetSide As String, ByVal Reserved As Boolean, ByVal IsEndStrut As Boolean)
         Dim BoltX As Double = SettingOut + m_StrutOffsetAlongX + StaggerPosition * m_StrutHolesPitchAlong / 2
         Dim BoltsX As Double = BoltX - StaggerPosition * (m_StrutNumBolts_X - 1) * m_StrutHolesPitchAlong / 2
         Dim BoltsZ As Double = m_MemberGuageLine1 + (m_StrutNumBolts_Y - 1) * m_MemberGuageLine2 / 2

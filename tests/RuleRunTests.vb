@@ -1,0 +1,87 @@
+Imports ASBaseLibrary
+Imports AstSTEELAUTOMATIONLib
+
+''' <summary>
+''' Runs the roof and side-rail rules as the host does: members 1800 apart between two supports
+''' 4000 (roof) or 4500 (wall) apart along world X, the values the host sets, Query, CreateObjects.
+''' </summary>
+Public Class RuleRunTests
+
+    Private Shared Function Member(ByVal Section As String, ByVal Depth As Double, ByVal X1 As Double, ByVal Y1 As Double, ByVal Z1 As Double, ByVal X2 As Double, ByVal Y2 As Double, ByVal Z2 As Double, Optional ByVal Roll As Double = 0) As StraightBeam
+        Dim Profile As New ProfType With {.SectionClass = If(Section.StartsWith("Z"), "Mivira Zeta Sections", "Mivira C Section"), .SectionName = Section, .Key = Section, .Depth = Depth, .Width = 80}
+        Return StraightBeam.Place(Profile, ConstructionHelpers.ConstructPoint3d(X1, Y1, Z1), ConstructionHelpers.ConstructPoint3d(X2, Y2, Z2), Roll)
+    End Function
+
+    Private Shared Function Place(ByVal Rule As ASRuleBase, ByVal ParamArray Inputs() As StraightBeam) As Joint
+        Dim Joint As New Joint With {.Rule = Rule}
+        For Each Input As StraightBeam In Inputs
+            Joint.InputObjects.Add(Input)
+        Next
+        Rule.Query(New AstUI)
+        Return Joint
+    End Function
+
+    ''' <summary>Two rafters, an eaves beam and three purlins of the given section, at mid span.</summary>
+    Private Shared Function Roof(ByVal Purlin As String, ByVal Condition As String, ByVal Valley As Integer, ByVal Cladding As String) As Joint
+        Dim Rule As New MiviraRoofAntiSag
+        For Each Value In {("NumberOfRafters", 2), ("NumberOfEavesBeams", 1), ("NumberOfPurlins", 3), ("ValleyCondition", Valley)}
+            Rule(Value.Item1).Value = Value.Item2
+        Next
+        Rule("RoofSystemType").Value = "MidSpan"
+        Rule("RoofCondition").Value = Condition
+        Rule("CladdingType").Value = Cladding
+        Return Place(Rule, Member("C300", 300, 0, -2000, -235, 0, 5000, -235), Member("C300", 300, 4000, -2000, -235, 4000, 5000, -235),
+                     Member("C20017", 200, -300, -1500, 0, 4300, -1500, 0),
+                     Member(Purlin, 170, -300, 0, 0, 4300, 0, 0), Member(Purlin, 170, -300, 1800, 0, 4300, 1800, 0), Member(Purlin, 170, -300, 3600, 0, 4300, 3600, 0))
+    End Function
+
+    Private Shared Function Parts(ByVal Joint As Joint, ByVal Role As String) As IEnumerable(Of StraightBeam)
+        Return Joint.CreatedObjects.OfType(Of StraightBeam)().Where(Function(Part) Part.Role.Name.StartsWith(Role))
+    End Function
+
+    ''' <summary>The levels, the digit after Role, of the parts whose role names start with Role.</summary>
+    Private Shared Function Levels(ByVal Joint As Joint, ByVal Role As String) As String
+        Return String.Concat(Parts(Joint, Role).Select(Function(Part) Part.Role.Name(Role.Length)).Distinct().OrderBy(Function(Level) Level))
+    End Function
+
+    <Theory>
+    <InlineData("Standard", 0, "Restrained", "VS", "0", "01", "")>
+    <InlineData("Standard", 0, "NonRestrained", "RS", "01", "01", "")>
+    <InlineData("MonoPitch", 1, "Restrained", "SB", "1", "1", "MINELIA SB12 MINELIA SBHD12")>
+    Public Sub RoofRestrainsTheMidSpanRowAsTheStandardAsks(ByVal Condition As String, ByVal Valley As Integer, ByVal Cladding As String, ByVal StrutType As String, ByVal BraceLevels As String, ByVal StrutLevels As String, ByVal SagBars As String)
+        Dim Joint As Joint = Roof("Z17016", Condition, Valley, Cladding)
+        Joint.Rule.CreateObjects()
+        Assert.Equal(StrutType, Joint.Rule("StrutType").Value)
+        Assert.Equal(BraceLevels, Levels(Joint, "Cold_Rolled_Diag_Tie#4"))
+        Assert.Single(Parts(Joint, "Cold_Rolled_Tie#5"))
+        Assert.Equal(StrutLevels, Levels(Joint, "Cold_Rolled_Strut#2"))
+        For Each Strut As StraightBeam In Parts(Joint, "Cold_Rolled_Strut#2")
+            ' Square to the purlins near half the span, from one purlin face to the next.
+            Assert.Equal(Strut.StartPoint.x, Strut.EndPoint.x, 6)
+            Assert.InRange(Strut.StartPoint.x, 1900, 2100)
+            Assert.Equal(1720, Strut.EndPoint.y - Strut.StartPoint.y, 6)
+        Next
+        Assert.Equal(SagBars, String.Join(" ", Parts(Joint, "Cold_Rolled_Acc#1").Select(Function(Bar) Bar.getProfType.getSectionName)))
+    End Sub
+
+    <Fact>
+    Public Sub SideRailStrutsTheThirdsAndBracesTheChosenLevel()
+        Dim Rule As New MiviraSideRail
+        Rule("StrutSystemType").Value = "ThirdSpan"
+        Rule("DiagonalBraceRailLevels").Value = "1"
+        Dim Joint As Joint = Place(Rule, Member("C300", 200, 0, 185, 0, 0, 185, 6000), Member("C300", 200, 4500, 185, 0, 4500, 185, 6000),
+                                   Member("Z17016", 170, -300, 0, 1000, 4800, 0, 1000, Math.PI / 2), Member("Z17016", 170, -300, 0, 2800, 4800, 0, 2800, Math.PI / 2), Member("Z17016", 170, -300, 0, 4600, 4800, 0, 4600, Math.PI / 2))
+        Rule.CreateObjects()
+        Dim Struts As List(Of StraightBeam) = Parts(Joint, "Cold_Rolled_Strut#11").ToList()
+        Assert.Equal({1500.0, 1500.0, 3000.0, 3000.0}, Struts.Select(Function(Strut) Math.Round(Strut.StartPoint.x)).OrderBy(Function(X) X))
+        Assert.All(Struts, Sub(Strut) Assert.Equal(1720, Strut.EndPoint.z - Strut.StartPoint.z, 6))
+        Assert.Equal("0", Levels(Joint, "Cold_Rolled_Diag_Tie#12"))
+    End Sub
+
+    <Fact>
+    Public Sub PurlinSectionMissingFromTheTableCancelsTheRun()
+        Dim Joint As Joint = Roof("Z99999", "Standard", 0, "Restrained")
+        Assert.Throws(Of CancelRuleException)(AddressOf Joint.Rule.CreateObjects)
+        Assert.Contains(String.Format(GeneralHelpers.DatabaseUtilities.GetGUIString(83550), "Z99999"), Joint.Messages)
+    End Sub
+End Class
