@@ -304,8 +304,12 @@ Friend Class ColdRolledStrutTypeA
     ''' </summary>
     Friend Shared Sub CreateStrut(ByVal SettingOut As Double, ByVal Member As StraightBeam, ByVal NextMember As StraightBeam, ByVal SystemCS As CS3d, ByVal HasNextMember As Boolean, ByVal LevelIndex As Integer, ByVal IsDiagonalBraceLevel As Boolean, ByRef Strut As StraightBeam, ByVal PreviousStrut As StraightBeam, ByVal StaggerPosition As Integer, ByVal RowIndex As Integer, ByVal OffsetSide As String, ByVal Reserved As Boolean, ByVal IsEndStrut As Boolean)
         Dim BoltX As Double = SettingOut + m_StrutOffsetAlongX + StaggerPosition * m_StrutHolesPitchAlong / 2
-        Dim BoltsX As Double = BoltX - StaggerPosition * (m_StrutNumBolts_X - 1) * m_StrutHolesPitchAlong / 2
-        Dim BoltsZ As Double = m_MemberGuageLine1 + (m_StrutNumBolts_Y - 1) * m_MemberGuageLine2 / 2
+        ' The centre of a group of bolts or holes: its columns run from the bolt line towards the
+        ' setting-out, its rows from the first gauge line along the next ones.
+        Dim ColumnsX = Function(Columns As Integer) BoltX - StaggerPosition * (Columns - 1) * m_StrutHolesPitchAlong / 2
+        Dim RowsZ = Function(Rows As Integer) m_MemberGuageLine1 + (Rows - 1) * m_MemberGuageLine2 / 2
+        Dim BoltsX As Double = ColumnsX(m_StrutNumBolts_X)
+        Dim BoltsZ As Double = RowsZ(m_StrutNumBolts_Y)
         Dim BoltedParts As AstObjectsArr = m_Joint.CreateObjectsArray
         BoltedParts.Add(Member)
         If PreviousStrut IsNot Nothing Then BoltedParts.Add(CreateCleat(PreviousStrut, eBeamEnd.kEnd, SystemCS, BoltsX, BoltsZ))
@@ -353,7 +357,7 @@ Friend Class ColdRolledStrutTypeA
         ' A diagonal brace end bolted under the cleat adds its grip for this member and row.
         Bolts.BindingLengthAddition = m_MemberThickness + m_Rule.BoltsAdditionalGripLenghts(LevelIndex, RowIndex)
         m_Rule.ResultObjects.Add(Bolts)
-        CreateHoles(Member, WebCS(SystemCS, Member, BoltX - StaggerPosition * (m_StrutNumHoleOnRail_X - 1) * m_StrutHolesPitchAlong / 2, m_MemberGuageLine1 + (m_StrutNumHoleOnRail_Y - 1) * m_MemberGuageLine2 / 2), m_StrutRailHoleType, m_StrutNumHoleOnRail_X, m_StrutNumHoleOnRail_Y, m_StrutHolesPitchAlong, m_MemberGuageLine2, m_StrutBoltsDiameter, m_Rule.ResultObjects)
+        CreateHoles(Member, WebCS(SystemCS, Member, ColumnsX(m_StrutNumHoleOnRail_X), RowsZ(m_StrutNumHoleOnRail_Y)), m_StrutRailHoleType, m_StrutNumHoleOnRail_X, m_StrutNumHoleOnRail_Y, m_StrutHolesPitchAlong, m_MemberGuageLine2, m_StrutBoltsDiameter, m_Rule.ResultObjects)
     End Sub
 
     ''' <summary>

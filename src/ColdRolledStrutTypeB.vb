@@ -174,8 +174,8 @@ Friend Class ColdRolledStrutTypeB
     ''' <summary>
     ''' Makes Member's sag-bar holes half a hole pitch to the stagger side of StrutDist and, when
     ''' there is a next purlin, the bar from Member's centre plane to NextMember's, heavy-duty in a
-    ''' braced bay. The bar ends on the next purlin's side of the next level, the stagger times
-    ''' StaggerPositionFactor, where that purlin's own holes are, so alternating sides give a
+    ''' braced bay. Its upper end takes the next level's side (the stagger times
+    ''' StaggerPositionFactor), where that purlin's own holes are, so alternating sides give a
     ''' zig-zag line. Both bar ends get the hooked end detail. Everything goes to ResultObjects.
     ''' </summary>
     Friend Shared Sub CreateSagBars(ByVal StrutDist As Double, ByVal Member As StraightBeam, ByVal NextMember As StraightBeam, ByVal CS As CS3d, ByRef ResultObjects As AstObjectsArr, ByVal LevelIndex As Integer, ByVal IsBraceLevel As Boolean)
