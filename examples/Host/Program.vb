@@ -6,7 +6,7 @@ Imports System.Reflection
 ''' name, runs it as the host does and prints what it made.
 ''' Usage: Host MODELFILE [--pages] [--save FILE] [--load FILE] [--export]
 ''' </summary>
-Module Program
+Public Module Program
     Private m_Values As Dictionary(Of String, String)
     Private m_MessagesShown As Integer
 
