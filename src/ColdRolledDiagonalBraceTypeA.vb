@@ -323,7 +323,7 @@ Friend Class ColdRolledDiagonalBraceTypeA
         If CSng(Math.Acos(Math.Abs(BraceVec.DotProduct(SettingOutCS.ZAxis))) * 180 / Math.PI) < m_ThisRule.Item("MinAngleOfDiagonalBrace").Value Then    ''' In case of Bracing Cleat
             If IsBrace = True Then
                 IsOrphanCreated = True
-                If Microsoft.VisualBasic.Left(m_TypeNameText, 8) = "Mivira" Then
+                If Microsoft.VisualBasic.Left(m_TypeNameText, 6) = "Mivira" Then
                     TypeName = "Mivira Purlin Cleat"
                     SectionName = "MINELIA-Unavailable"
                 Else

@@ -294,7 +294,7 @@ Partial Friend Class ColdRolledEavesTieTypeA
 
     Private Shared ReadOnly Property EavesBraceCleatCommodity() As String
         Get
-            Return m_Rule("ETRestraintBracketName").Value
+            Return m_Rule("ETRestraintBracketCommodity").Value
         End Get
     End Property
 

@@ -1210,9 +1210,8 @@ Public Class SideRailAntiSagType1
 			'First pass checks the braces, second pass creates them
 			For Me.m_LevelCount = 0 To (m_NumberOfSideRails - 2)
 				' A level n (1-based) gets a brace only if its number appears in the comma list
-				' from the combo. Array.BinarySearch assumes strLevelText is sorted under the
-				' default string comparer.
-				If Array.BinarySearch(strLevelText, (m_LevelCount + 1).ToString) < 0 Then
+				' from the combo.
+				If Array.IndexOf(strLevelText, (m_LevelCount + 1).ToString) < 0 Then
 					m_IsDiagonalBrace(m_LevelCount) = False
 				Else
 					m_IsDiagonalBrace(m_LevelCount) = True
@@ -1904,9 +1903,9 @@ Public Class SideRailAntiSagType1
 			m_DiagonalBraceOffset_Z_RailCleat = CType(m_FBOffsetfromRefHoles, Single)
 
 			If m_DBOrientationWithColumn = 1 Then
-				distBetweenPoints = -90.0
+				distBetweenPoints = -PI / 2
 			Else
-				distBetweenPoints = 90.0
+				distBetweenPoints = PI / 2
 			End If
 
 			If m_FBRefHoles > 1 Then
@@ -1947,7 +1946,7 @@ Public Class SideRailAntiSagType1
 		Dim BraceCleatHoleCS As New CS3d
 		Dim BraceCleatHoles As AstObjectsArr = ThisJoint.CreateObjectsArray
 
-		' distBetweenPoints is +-90.0 only for RailCleat and 0 otherwise, so other fixings get no
+		' distBetweenPoints is +-PI / 2 only for RailCleat and 0 otherwise, so other fixings get no
 		' extra roll. The rotation is reversed straight after the beam is created, so CS ends in
 		' the orientation it arrived with.
 		CS.RotateCSAroundY(distBetweenPoints)

@@ -35,6 +35,22 @@ Public Class RuleRunTests
                      Member(Purlin, 170, -300, 0, 0, 4300, 0, 0), Member(Purlin, 170, -300, 1800, 0, 4300, 1800, 0), Member(Purlin, 170, -300, 3600, 0, 4300, 3600, 0))
     End Function
 
+    ''' <summary>
+    ''' Two columns and Rails rails of the given section 1800 apart, struts at thirds, braces at the
+    ''' chosen levels, created with any message box closed.
+    ''' </summary>
+    Private Shared Function SideRail(ByVal Rail As String, ByVal Rails As Integer, ByVal Chosen As String) As Joint
+        Dim Rule As New MiviraSideRail
+        Rule("StrutSystemType").Value = "ThirdSpan"
+        Rule("DiagonalBraceRailLevels").Value = Chosen
+        Dim Joint As Joint = Place(Rule, {Member("C300", 200, 0, 185, 0, 0, 185, 2000 * Rails), Member("C300", 200, 4500, 185, 0, 4500, 185, 2000 * Rails)}.Concat(
+                                   Enumerable.Range(0, Rails).Select(Function(I) Member(Rail, CInt(Rail.Substring(1, 3)), -300, 0, 1000 + 1800 * I, 4800, 0, 1000 + 1800 * I, Math.PI / 2))).ToArray())
+        Using New Host.DialogWatcher(New Queue(Of String))
+            Rule.CreateObjects()
+        End Using
+        Return Joint
+    End Function
+
     Private Shared Function Parts(ByVal Joint As Joint, ByVal Role As String) As IEnumerable(Of StraightBeam)
         Return Joint.CreatedObjects.OfType(Of StraightBeam)().Where(Function(Part) Part.Role.Name.StartsWith(Role))
     End Function
@@ -66,16 +82,38 @@ Public Class RuleRunTests
 
     <Fact>
     Public Sub SideRailStrutsTheThirdsAndBracesTheChosenLevel()
-        Dim Rule As New MiviraSideRail
-        Rule("StrutSystemType").Value = "ThirdSpan"
-        Rule("DiagonalBraceRailLevels").Value = "1"
-        Dim Joint As Joint = Place(Rule, Member("C300", 200, 0, 185, 0, 0, 185, 6000), Member("C300", 200, 4500, 185, 0, 4500, 185, 6000),
-                                   Member("Z17016", 170, -300, 0, 1000, 4800, 0, 1000, Math.PI / 2), Member("Z17016", 170, -300, 0, 2800, 4800, 0, 2800, Math.PI / 2), Member("Z17016", 170, -300, 0, 4600, 4800, 0, 4600, Math.PI / 2))
-        Rule.CreateObjects()
+        Dim Joint As Joint = SideRail("Z17016", 3, "1")
         Dim Struts As List(Of StraightBeam) = Parts(Joint, "Cold_Rolled_Strut#11").ToList()
         Assert.Equal({1500.0, 1500.0, 3000.0, 3000.0}, Struts.Select(Function(Strut) Math.Round(Strut.StartPoint.x)).OrderBy(Function(X) X))
         Assert.All(Struts, Sub(Strut) Assert.Equal(1720, Strut.EndPoint.z - Strut.StartPoint.z, 6))
         Assert.Equal("0", Levels(Joint, "Cold_Rolled_Diag_Tie#12"))
+    End Sub
+
+    ''' <summary>
+    ''' Levels past 9 are found in the chosen list, which is not sorted as text, and kept. A RailCleat
+    ''' brace is rolled a quarter turn, so its Y axis stays square to the rails (world X).
+    ''' </summary>
+    <Theory>
+    <InlineData("Z17016", 12, "2,10", "19")>
+    <InlineData("Z20017", 3, "1", "0")>
+    Public Sub SideRailBracesEveryChosenLevelSquareToTheRails(ByVal Rail As String, ByVal Rails As Integer, ByVal Chosen As String, ByVal BraceLevels As String)
+        Dim Joint As Joint = SideRail(Rail, Rails, Chosen)
+        Assert.Equal(Chosen, Joint.Rule("DiagonalBraceRailLevels").Value)
+        Assert.Equal(BraceLevels, Levels(Joint, "Cold_Rolled_Diag_Tie#12"))
+        Assert.All(Parts(Joint, "Cold_Rolled_Diag_Tie#12"), Sub(Brace) Assert.Equal(0, Brace.getSysCSStart().YAxis.x, 6))
+    End Sub
+
+    ''' <summary>A Mivira roof's too-flat braces become Mivira cleats; the eaves-tie cleats carry the bracket commodity.</summary>
+    <Theory>
+    <InlineData("MinAngleOfDiagonalBrace", 89, "Cold_Rolled_Diag_Tie#4", " Mivira Purlin Cleat MINELIA-Unavailable ")>
+    <InlineData("ETRestraintBracketCommodity", "EC1", "Cold_Rolled_Acc#7", " item EC1 ")>
+    Public Sub RoofCleatsFollowTheMakerAndTheBracketValues(ByVal Name As String, ByVal Value As Object, ByVal Role As String, ByVal Text As String)
+        Dim Joint As Joint = Roof("Z17016", "Standard", 0, "Restrained")
+        Joint.Rule(Name).Value = Value
+        Using New Host.DialogWatcher(New Queue(Of String))
+            Joint.Rule.CreateObjects()
+        End Using
+        Assert.Equal(2, Parts(Joint, Role).Count(Function(Part) Part.ToString().Contains(Text)))
     End Sub
 
     <Fact>
