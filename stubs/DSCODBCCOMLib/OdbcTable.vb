@@ -16,6 +16,9 @@ Namespace DSCODBCCOMLib
         Public Function Search() As Object
             Throw New NotImplementedException()
         End Function
+        Public Function Rows() As IList(Of Object())
+            Throw New NotImplementedException()
+        End Function
         Public Function GetAt(ByVal Column As Integer) As Object
             Throw New NotImplementedException()
         End Function
