@@ -14,7 +14,6 @@ Namespace AxASTCONTROLSLib
         Protected ReadOnly Caption As New Label With {.Dock = DockStyle.Left, .Width = 150, .TextAlign = ContentAlignment.MiddleLeft}
         ''' <summary>True while code sets the value, so that no user event is raised.</summary>
         Protected Setting As Boolean
-        Private m_State As AxHost.State
 
         ''' <summary>Shows Editor beside the caption.</summary>
         Protected Sub Add(ByVal Editor As Control)
@@ -23,12 +22,8 @@ Namespace AxASTCONTROLSLib
             Controls.Add(Caption)
         End Sub
 
-        Public Property OcxState As AxHost.State
-            Get
-                Return m_State
-            End Get
+        Public WriteOnly Property OcxState As AxHost.State
             Set(ByVal Value As AxHost.State)
-                m_State = Value
                 If TypeOf Value Is AstState Then ApplyState(DirectCast(Value, AstState))
             End Set
         End Property
@@ -166,18 +161,13 @@ Namespace AxASTCONTROLSLib
         Inherits AxAstControl
 
         Private ReadOnly Picture As New PictureBox With {.Dock = DockStyle.Fill, .SizeMode = PictureBoxSizeMode.Zoom}
-        Private m_Key As Integer
 
         Public Sub New()
             Controls.Add(Picture)
         End Sub
 
-        Public Property Key As Integer
-            Get
-                Return m_Key
-            End Get
+        Public WriteOnly Property Key As Integer
             Set(ByVal Value As Integer)
-                m_Key = Value
                 Dim Bitmap As IO.Stream = GetType(AxAstControls).Assembly.GetManifestResourceStream(Value & ".bmp")
                 Picture.Image = If(Bitmap Is Nothing, Nothing, Image.FromStream(Bitmap))
             End Set
