@@ -1,6 +1,3 @@
-' The tests show forms, which WinForms runs one at a time.
-<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
-
 Public Class ASMessageBoxTests
 
     ''' <summary>
