@@ -812,6 +812,7 @@ Public MustInherit Class ApexTieLanriLor
     End Sub
 
     Private Sub CalcTiePositions()
+        m_TiePositions.Clear()
         If Me.Item(JS_DESIGN_SYSTEM_EXIST).Value = eDesignSystemExist.kDSNotExist Then
             Dim span As Double
             Dim rafterPt1 As DSCGEOMCOMLib.Point3d

@@ -650,6 +650,7 @@ Public Class RoofAntiSagType1
             ' Brace levels are 1-based bays between purlin i-1 and i, so the top bay is
             ' NumberOfPurlins-1. For example, with 5 purlins DB_1_Top stores "1,4". The _Rev codes
             ' also flip the top brace and add 6 grip to columns 0 and 1 of that top level.
+            IsTopBraceInversed = False
             Select Case CStr(MemberTable.GetAt(8))
                 Case "DB_1"
                     Me(P_DIAGONAL_BRACE_PURLIN_LEVELS_STD).Value = "1"

@@ -23,9 +23,11 @@ Public Class ApexTieTests
         Return Model.Joint.CreatedObjects.OfType(Of StraightBeam)().Where(Function(B) B.IsMainPart).ToList()
     End Function
 
+    Private Const RafterPicks As String = "pick P1" & vbLf & "pick P2" & vbLf & "pick none" & vbLf & "pick R1" & vbLf & "pick R2"
+
     <Fact>
     Public Sub PurlinsAndRaftersGiveTiesAtMidSpan()
-        Dim Model As ModelFile = Run("pick P1" & vbLf & "pick P2" & vbLf & "pick none" & vbLf & "pick R1" & vbLf & "pick R2")
+        Dim Model As ModelFile = Run(RafterPicks)
         Assert.Equal(eDesignSystemExist.kDSNotExist, CType(Model.Joint.Rule("DesignSystemExist").Value, eDesignSystemExist))
         Dim Tie As StraightBeam = Assert.Single(CentreTies(Model))
         ' Half way between the rafters (x = 0 and 6000), moved half the hole pitch (70) to the left.
@@ -38,6 +40,20 @@ Public Class ApexTieTests
         Dim Model As ModelFile = Run("pick P1" & vbLf & "pick P2" & vbLf & "pick T1 T2")
         Assert.Equal(eDesignSystemExist.kDSExist, CType(Model.Joint.Rule("DesignSystemExist").Value, eDesignSystemExist))
         Assert.Equal(2, CentreTies(Model).Count)
+    End Sub
+
+    <Fact>
+    Public Sub ThirdSpanOnThePageGivesTwoTies()
+        Dim Model As ModelFile = Run(RafterPicks)
+        Dim Rule As ASRuleBase = Model.Joint.Rule
+        Rule.GetUserPages(New RulePageArray, Nothing)
+        Dim Page As ApexTieDesignSystem = Rule.Dialogs.Pages.OfType(Of ApexTieDesignSystem).Single
+        Page.CurrentRule = Rule
+        Assert.False(Page.Controls("SettingOut1Edit").Enabled)
+        Dim List As ComboBox = Page.Controls("ApexSystemTypeList").Controls.OfType(Of ComboBox).Single
+        List.SelectedIndex = List.FindStringExact("Third span")
+        Assert.Equal("ThirdSpan", Rule("ApexSystemType").Value)
+        Assert.Equal({2000 - 35, 4000 - 35}, From Tie In CentreTies(Model) Select Math.Round(Tie.StartPoint.x))
     End Sub
 
     <Fact>

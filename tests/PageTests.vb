@@ -1,5 +1,3 @@
-Imports AstSTEELAUTOMATIONLib
-Imports ASBaseLibrary
 Imports DSCGEOMCOMLib
 
 ' The Windows Forms of Mono take one test at a time.

@@ -81,6 +81,18 @@ Public Class RuleRunTests
     End Sub
 
     <Fact>
+    Public Sub ARunAfterAReversedStandardBracesAsAFreshRun()
+        Dim Braces As Func(Of Joint, String) = Function(Joint) String.Join(vbLf, Parts(Joint, "Cold_Rolled_Diag_Tie#4"))
+        Dim Edited As Joint = Roof("Z17016", "Standard", 1, "NonRestrained")
+        Edited.Rule.CreateObjects()
+        Edited.Rule("ValleyCondition").Value = 0
+        Edited.Rule.CreateObjects()
+        Dim Fresh As Joint = Roof("Z17016", "Standard", 0, "NonRestrained")
+        Fresh.Rule.CreateObjects()
+        Assert.Equal(Braces(Fresh), Braces(Edited))
+    End Sub
+
+    <Fact>
     Public Sub SideRailStrutsTheThirdsAndBracesTheChosenLevel()
         Dim Joint As Joint = SideRail("Z17016", 3, "1")
         Dim Struts As List(Of StraightBeam) = Parts(Joint, "Cold_Rolled_Strut#11").ToList()
