@@ -39,12 +39,12 @@ Public Class RuleRunTests
     ''' Two columns and Rails rails of the given section 1800 apart, struts at thirds, braces at the
     ''' chosen levels, created with any message box closed.
     ''' </summary>
-    Private Shared Function SideRail(ByVal Rail As String, ByVal Rails As Integer, ByVal Chosen As String) As Joint
+    Private Shared Function SideRail(ByVal Rail As String, ByVal Rails As Integer, ByVal Chosen As String, Optional ByVal Gap As Integer = 1800, Optional ByVal Span As Integer = 4500) As Joint
         Dim Rule As New MiviraSideRail
         Rule("StrutSystemType").Value = "ThirdSpan"
         Rule("DiagonalBraceRailLevels").Value = Chosen
-        Dim Joint As Joint = Place(Rule, {Member("C300", 200, 0, 185, 0, 0, 185, 2000 * Rails), Member("C300", 200, 4500, 185, 0, 4500, 185, 2000 * Rails)}.Concat(
-                                   Enumerable.Range(0, Rails).Select(Function(I) Member(Rail, CInt(Rail.Substring(1, 3)), -300, 0, 1000 + 1800 * I, 4800, 0, 1000 + 1800 * I, Math.PI / 2))).ToArray())
+        Dim Joint As Joint = Place(Rule, {Member("C300", 200, 0, 185, 0, 0, 185, 2000 * Rails), Member("C300", 200, Span, 185, 0, Span, 185, 2000 * Rails)}.Concat(
+                                   Enumerable.Range(0, Rails).Select(Function(I) Member(Rail, CInt(Rail.Substring(1, 3)), -300, 0, 1000 + Gap * I, Span + 300, 0, 1000 + Gap * I, Math.PI / 2))).ToArray())
         Using New Host.DialogWatcher(New Queue(Of String))
             Rule.CreateObjects()
         End Using
@@ -103,16 +103,17 @@ Public Class RuleRunTests
 
     ''' <summary>
     ''' Levels past 9 are found in the chosen list, which is not sorted as text, and kept. A RailCleat
-    ''' brace is rolled a quarter turn, so its Y axis stays square to the rails (world X).
+    ''' brace is rolled a quarter turn to the side its table row gives (Z17016 one way, Z20017 the
+    ''' other), also when it lies flat.
     ''' </summary>
     <Theory>
-    <InlineData("Z17016", 12, "2,10", "19")>
-    <InlineData("Z20017", 3, "1", "0")>
-    Public Sub SideRailBracesEveryChosenLevelSquareToTheRails(ByVal Rail As String, ByVal Rails As Integer, ByVal Chosen As String, ByVal BraceLevels As String)
-        Dim Joint As Joint = SideRail(Rail, Rails, Chosen)
+    <InlineData("Z17016", 12, 1800, 4500, "2,10", "19", -1)>
+    <InlineData("Z20017", 3, 600, 9000, "1", "0", 1)>
+    Public Sub SideRailBracesEveryChosenLevelRolledAsTheTableSays(ByVal Rail As String, ByVal Rails As Integer, ByVal Gap As Integer, ByVal Span As Integer, ByVal Chosen As String, ByVal BraceLevels As String, ByVal Side As Integer)
+        Dim Joint As Joint = SideRail(Rail, Rails, Chosen, Gap, Span)
         Assert.Equal(Chosen, Joint.Rule("DiagonalBraceRailLevels").Value)
         Assert.Equal(BraceLevels, Levels(Joint, "Cold_Rolled_Diag_Tie#12"))
-        Assert.All(Parts(Joint, "Cold_Rolled_Diag_Tie#12"), Sub(Brace) Assert.Equal(0, Brace.getSysCSStart().YAxis.x, 6))
+        Assert.All(Parts(Joint, "Cold_Rolled_Diag_Tie#12"), Sub(Brace) Assert.Equal(Side, Brace.getSysCSStart().YAxis.y, 6))
     End Sub
 
     ''' <summary>A Mivira roof's too-flat braces become Mivira cleats; the eaves-tie cleats carry the bracket commodity.</summary>

@@ -107,15 +107,20 @@ Public Module Program
         Rule.GetUserPages(Pages, New PropertySheetData)
         Dim Tabs As New TabControl With {.Dock = DockStyle.Fill}
         For Index As Integer = 0 To Pages.Pages.Count - 1
+            ' The sheet holds each page in a form of its own, as the host's property sheet does.
             Dim Page As ASPropertyPageBase = Pages.Pages(Index)
-            Page.TopLevel = False
-            Page.FormBorderStyle = FormBorderStyle.None
-            Page.Dock = DockStyle.Fill
+            Dim Holder As New Form
+            For Each Shown As Form In {Holder, Page}
+                Shown.TopLevel = False
+                Shown.FormBorderStyle = FormBorderStyle.None
+                Shown.Dock = DockStyle.Fill
+                Shown.Show()
+            Next
+            Holder.Controls.Add(Page)
             Dim Tab As New TabPage(GeneralHelpers.DatabaseUtilities.GetUPSString(Pages.Captions(Index)))
-            Tab.Controls.Add(Page)
+            Tab.Controls.Add(Holder)
             Tabs.TabPages.Add(Tab)
             Page.CurrentRule = Rule
-            Page.Show()
         Next
         Dim Sheet As New Form With {.Text = GeneralHelpers.DatabaseUtilities.GetUPSString(Rule.Dialogs.MainTitle), .Width = 640, .Height = 520}
         Sheet.Controls.Add(Tabs)

@@ -61,12 +61,17 @@ Namespace AstSTEELAUTOMATIONLib
         AST_PROFREF_MasterPoint = 9
     End Enum
 
+    ''' <summary>
+    ''' A profile's depth is its extent along the beam's Z axis and its width along Y. The
+    ''' section names measure the other way round: the section width runs along Z, the height
+    ''' along Y.
+    ''' </summary>
     Public Enum eProfCommonData
         AST_ProfTypeData_Eps
         cdProfileDepth
-        PROF_SECT_HEIGHT = cdProfileDepth
+        PROF_SECT_WIDTH = cdProfileDepth
         kWidth
-        PROF_SECT_WIDTH = kWidth
+        PROF_SECT_HEIGHT = kWidth
         cdFlangeWidth
         PROF_WEB_THICK
     End Enum
