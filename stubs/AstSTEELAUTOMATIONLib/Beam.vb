@@ -1,7 +1,8 @@
 ' Stand-in for the CAD host's automation library AstSTEELAUTOMATIONLib: beams. A beam is its
 ' profile, its start and end points on the system line and its orientation; its coordinate
 ' systems, reference axes and body are computed from them. Features added to a beam (shortenings,
-' notches, hole patterns) are recorded on it. The host's solid modelling is not rebuilt.
+' notches, hole patterns) record the beam they belong to. The host's solid modelling is not
+' rebuilt.
 Imports DSCGEOMCOMLib
 
 Namespace AstSTEELAUTOMATIONLib
@@ -23,7 +24,6 @@ Namespace AstSTEELAUTOMATIONLib
         Private ReadOnly m_ZAxis As New Vector3d
         Private m_RefAxis As eProfRefAxis = eProfRefAxis.kAxisPrincipal
 
-        Public ReadOnly Property Features As New List(Of AstObject)
         Public Property Material As String = ""
         Public Property Coating As String = ""
         Public Property Denotation As String = ""
@@ -332,20 +332,15 @@ Namespace AstSTEELAUTOMATIONLib
         End Function
 
         Public Function addBeamShortening(ByVal AtEnd As eBeamEnd, ByVal CutPlane As plane) As BeamShortening
-            Return AddFeature(New BeamShortening(Me, AtEnd, CutPlane))
+            Return New BeamShortening(Me, AtEnd, CutPlane)
         End Function
 
         Public Function addBeamMultiContourNotch(ByVal NotchRole As Role, ByVal AtEnd As eBeamEnd, ByVal Contour As AugPolygon3d) As BeamNotch
-            Return AddFeature(New BeamNotch(Me, NotchRole, AtEnd, Contour))
+            Return New BeamNotch(Me, NotchRole, AtEnd, Contour)
         End Function
 
         Public Function CreateHolePattern(ByVal HoleRole As Role, ByVal HoleType As eHoleType, ByVal Arranger As ePatternArranger, ByVal Diameter As Double, ByVal AtEnd As eBeamEnd, ByVal HoleCS As CS3d) As Hole
-            Return AddFeature(New Hole(Me, HoleRole, HoleType, Diameter, HoleCS))
-        End Function
-
-        Private Function AddFeature(Of T As AstObject)(ByVal Feature As T) As T
-            Features.Add(Feature)
-            Return Feature
+            Return New Hole(Me, HoleRole, HoleType, Diameter, HoleCS)
         End Function
 
         Public Overrides Function RoleName() As String

@@ -16,14 +16,6 @@ Namespace AstSTEELAUTOMATIONLib
             If PartCS IsNot Nothing Then m_CS.Matrix3d = PartCS.Matrix3d
         End Sub
 
-        Public ReadOnly Property CS As CS3d
-            Get
-                Dim Result As New CS3d
-                Result.Matrix3d = m_CS.Matrix3d
-                Return Result
-            End Get
-        End Property
-
         Protected Function Placement() As String
             Return " at " & Fmt(m_CS.Origin)
         End Function
@@ -148,7 +140,6 @@ Namespace AstSTEELAUTOMATIONLib
         Inherits PlacedObject
 
         Private ReadOnly m_Width, m_Length, m_Thickness As Double
-        Public ReadOnly Property Features As New List(Of AstObject)
 
         Public Sub New(ByVal PlateRole As Role, ByVal Width As Double, ByVal Length As Double, ByVal Thickness As Double, ByVal PlateCS As CS3d)
             MyBase.New(PlateRole, PlateCS)
@@ -158,9 +149,7 @@ Namespace AstSTEELAUTOMATIONLib
         End Sub
 
         Public Function CreateHolePattern(ByVal HoleRole As Role, ByVal HoleType As eHoleType, ByVal Arranger As ePatternArranger, ByVal Diameter As Double, ByVal HoleCS As CS3d) As Hole
-            Dim Result As New Hole(Me, HoleRole, HoleType, Diameter, HoleCS)
-            Features.Add(Result)
-            Return Result
+            Return New Hole(Me, HoleRole, HoleType, Diameter, HoleCS)
         End Function
 
         Public Overrides Function ToString() As String
