@@ -84,23 +84,6 @@ Public Class PageTests
         Page.ValidateChildren(ValidationConstraints.None)
     End Sub
 
-    ''' <summary>Does Act, closing the message box it shows; gives the box's text (Mono's box keeps it in msgbox_text).</summary>
-    Private Shared Function Answer(ByVal Act As Action) As String
-        Dim Text As String = Nothing
-        Dim Closer As New Timer With {.Interval = 100}
-        AddHandler Closer.Tick,
-            Sub()
-                For Each Box As Form In Application.OpenForms
-                    Text = Box.GetType.GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)?.GetValue(Box)
-                    If Text IsNot Nothing Then Closer.Stop() : Box.Close() : Exit For
-                Next
-            End Sub
-        Closer.Start()
-        Act()
-        Closer.Dispose()
-        Return Text
-    End Function
-
     Private Shared Function StrutRows(ByVal Rule As ASRuleBase) As Integer
         Return (From Part In Rule.Joint.CreatedObjects.OfType(Of StraightBeam)() Where Part.Role.Name Like "*Strut[#]*" Select Part.Role.Name.Last).Distinct.Count
     End Function
@@ -156,7 +139,10 @@ Public Class PageTests
     Public Sub StrutSystemRefusesThreeZeroSettingOuts()
         Dim Rule = SideRail("StrutSystemType", "UserDefined", "SettingOut1", 3000.0, "SettingOut2", 0.0)
         Dim Page = Open(Of StrutSystemPage)(Rule)
-        Assert.Equal(GeneralHelpers.DatabaseUtilities.GetGUIString(83555), Answer(Sub() Type(Page, "SettingOut1Edit", "0")))
+        Using Watcher As New Host.DialogWatcher(New Queue(Of String))
+            Type(Page, "SettingOut1Edit", "0")
+            Assert.EndsWith(": " & GeneralHelpers.DatabaseUtilities.GetGUIString(83555), Assert.Single(Watcher.Shown))
+        End Using
         Assert.Equal(3000.0, CType(Page.Controls("SettingOut1Edit"), AxASTCONTROLSLib.AxAstUnitControl).DoubleValue)
         Assert.Equal(0, Runs)
         Type(Page, "SettingOut1Edit", "2000")

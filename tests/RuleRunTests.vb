@@ -1,6 +1,3 @@
-Imports ASBaseLibrary
-Imports AstSTEELAUTOMATIONLib
-
 ''' <summary>
 ''' Runs the roof and side-rail rules as the host does: members 1800 apart between two supports
 ''' 4000 (roof) or 4500 (wall) apart along world X, the values the host sets, Query, CreateObjects.

@@ -313,8 +313,6 @@ Namespace DSCODBCCOMLib
 
         Private NotInheritable Class TableData
             Public ReadOnly Name As String
-            Public ReadOnly FilePath As String
-            Public ReadOnly Header As String()
             Public ReadOnly Rows As List(Of RowData)
             Private ReadOnly m_WriteTime As DateTime
             Private ReadOnly m_Length As Long
@@ -324,28 +322,24 @@ Namespace DSCODBCCOMLib
 
             Private Sub New(ByVal tableName As String, ByVal fullPath As String, ByVal info As FileInfo)
                 Name = tableName
-                FilePath = fullPath
                 m_WriteTime = info.LastWriteTimeUtc
                 m_Length = info.Length
                 Rows = New List(Of RowData)()
 
                 Dim lines As String() = File.ReadAllLines(fullPath, New UTF8Encoding(False))
+                Dim headerRead As Boolean = False
                 For Each rawLine As String In lines
                     Dim line As String = rawLine.TrimEnd(ChrW(13), ChrW(10))
                     Dim content As String = line.Trim()
                     If content.Length = 0 OrElse content.StartsWith("#", StringComparison.Ordinal) Then
                         Continue For
                     End If
-                    Dim cells As String() = line.Split(ChrW(9))
-                    If Header Is Nothing Then
-                        Header = cells
-                    Else
-                        Rows.Add(New RowData(cells))
+                    ' The first line left is the header, for readers only.
+                    If headerRead Then
+                        Rows.Add(New RowData(line.Split(ChrW(9))))
                     End If
+                    headerRead = True
                 Next
-                If Header Is Nothing Then
-                    Header = New String() {}
-                End If
             End Sub
 
             Public Shared Function Load(ByVal fullPath As String, ByVal tableName As String) As TableData
