@@ -33,17 +33,19 @@ Public Class RuleRunTests
     End Function
 
     ''' <summary>
-    ''' Two columns and Rails rails of the given section 1800 apart, struts at thirds, braces at the
-    ''' chosen levels, created with any message box closed.
+    ''' Two columns and Rails rails of the given section 1800 apart, given bottom-up or top-down,
+    ''' struts at thirds, braces at the chosen levels, created with any message box closed and
+    ''' noted with the joint's messages.
     ''' </summary>
-    Private Shared Function SideRail(ByVal Rail As String, ByVal Rails As Integer, ByVal Chosen As String, Optional ByVal Gap As Integer = 1800, Optional ByVal Span As Integer = 4500) As Joint
+    Private Shared Function SideRail(ByVal Rail As String, ByVal Rails As Integer, ByVal Chosen As String, Optional ByVal Gap As Integer = 1800, Optional ByVal Span As Integer = 4500, Optional ByVal TopDown As Boolean = False) As Joint
         Dim Rule As New MiviraSideRail
         Rule("StrutSystemType").Value = "ThirdSpan"
         Rule("DiagonalBraceRailLevels").Value = Chosen
         Dim Joint As Joint = Place(Rule, {Member("C300", 200, 0, 185, 0, 0, 185, 2000 * Rails), Member("C300", 200, Span, 185, 0, Span, 185, 2000 * Rails)}.Concat(
-                                   Enumerable.Range(0, Rails).Select(Function(I) Member(Rail, CInt(Rail.Substring(1, 3)), -300, 0, 1000 + Gap * I, Span + 300, 0, 1000 + Gap * I, Math.PI / 2))).ToArray())
-        Using New Host.DialogWatcher(New Queue(Of String))
+                                   Enumerable.Range(0, Rails).Select(Function(I) If(TopDown, Rails - 1 - I, I)).Select(Function(Level) Member(Rail, CInt(Rail.Substring(1, 3)), -300, 0, 1000 + Gap * Level, Span + 300, 0, 1000 + Gap * Level, Math.PI / 2))).ToArray())
+        Using Watcher As New Host.DialogWatcher(New Queue(Of String))
             Rule.CreateObjects()
+            Joint.Messages.AddRange(Watcher.Shown)
         End Using
         Return Joint
     End Function
@@ -89,13 +91,18 @@ Public Class RuleRunTests
         Assert.Equal(Braces(Fresh), Braces(Edited))
     End Sub
 
-    <Fact>
-    Public Sub SideRailStrutsTheThirdsAndBracesTheChosenLevel()
-        Dim Joint As Joint = SideRail("Z17016", 3, "1")
+    ''' <summary>Steep braces are diagonal ties, with no substitute and no message, whichever way the rails are given.</summary>
+    <Theory>
+    <InlineData(False)>
+    <InlineData(True)>
+    Public Sub SideRailStrutsTheThirdsAndBracesTheChosenLevel(ByVal TopDown As Boolean)
+        Dim Joint As Joint = SideRail("Z17016", 3, "1", TopDown:=TopDown)
         Dim Struts As List(Of StraightBeam) = Parts(Joint, "Cold_Rolled_Strut#11").ToList()
         Assert.Equal({1500.0, 1500.0, 3000.0, 3000.0}, Struts.Select(Function(Strut) Math.Round(Strut.StartPoint.x)).OrderBy(Function(X) X))
-        Assert.All(Struts, Sub(Strut) Assert.Equal(1720, Strut.EndPoint.z - Strut.StartPoint.z, 6))
+        Assert.All(Struts, Sub(Strut) Assert.Equal(1720, Math.Abs(Strut.EndPoint.z - Strut.StartPoint.z), 6))
         Assert.Equal("0", Levels(Joint, "Cold_Rolled_Diag_Tie#12"))
+        Assert.All(Parts(Joint, "Cold_Rolled_Diag_Tie#12"), Sub(Brace) Assert.Contains(" Mivira Diagonal Tie MINELIA DB50 ", Brace.ToString()))
+        Assert.Empty(Joint.Messages)
     End Sub
 
     ''' <summary>

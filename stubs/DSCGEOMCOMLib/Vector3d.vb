@@ -107,9 +107,9 @@ Namespace DSCGEOMCOMLib
             Return IsParallelWith(Other) AndAlso DotProduct(Other) > 0
         End Function
 
-        ''' <summary>Angle to Other in radians, 0 to PI. Zero when either vector is zero.</summary>
+        ''' <summary>Angle between the lines of this vector and Other in radians, 0 to PI / 2. Zero when either vector is zero.</summary>
         Public Function GetAngle(ByVal Other As Vector3d) As Double
-            Return Math.Atan2(CrossProduct(Other).Length, DotProduct(Other))
+            Return Math.Atan2(CrossProduct(Other).Length, Math.Abs(DotProduct(Other)))
         End Function
 
         ''' <summary>Removes, in place, the component along the normal of Target.</summary>
