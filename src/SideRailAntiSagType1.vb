@@ -1010,9 +1010,8 @@ Public Class SideRailAntiSagType1
 				pCS.RotateCSAroundZ(PI)
 			End If
 
-			' IndexOf("CW") > 0 holds only when "CW" appears after the first character of the
-			' standard name.
-			If (pCS.YAxis.IsCodirectionalWith(pRAILCS.YAxis) = False And m_MemberStandards.IndexOf("CW") > 0) Then
+			' IndexOf("CW") >= 0 holds when "CW" appears anywhere in the standard name.
+			If (pCS.YAxis.IsCodirectionalWith(pRAILCS.YAxis) = False And m_MemberStandards.IndexOf("CW") >= 0) Then
 				m_FBOffsetFromRail = -m_RailCleatThk
 			End If
 
@@ -1229,9 +1228,9 @@ Public Class SideRailAntiSagType1
 
 			For Me.m_LevelCount = 0 To (m_NumberOfSideRails - 2)
 				If m_IsDiagonalBrace(m_LevelCount) Then
-					' Building pass: the rails are passed in the opposite order to the checking
-					' pass, with level+1 as BottomRail and level as TopRail.
-					m_IsDiagonalBrace(m_LevelCount) = CreateDiagonalBrace(pRailsList(m_LevelCount + 1), pRailsList(m_LevelCount), pCS, pColumnA, pColumnB, True)
+					' Building pass: the rails are passed in the same order as the checking pass,
+					' with level as BottomRail and level+1 as TopRail.
+					m_IsDiagonalBrace(m_LevelCount) = CreateDiagonalBrace(pRailsList(m_LevelCount), pRailsList(m_LevelCount + 1), pCS, pColumnA, pColumnB, True)
 				End If
 			Next m_LevelCount
 

@@ -102,6 +102,8 @@ Public Class RuleRunTests
         Assert.All(Struts, Sub(Strut) Assert.Equal(1720, Math.Abs(Strut.EndPoint.z - Strut.StartPoint.z), 6))
         Assert.Equal("0", Levels(Joint, "Cold_Rolled_Diag_Tie#12"))
         Assert.All(Parts(Joint, "Cold_Rolled_Diag_Tie#12"), Sub(Brace) Assert.Contains(" Mivira Diagonal Tie MINELIA DB50 ", Brace.ToString()))
+        ' Each brace starts on the level's first rail, where its first strut starts, as the checking pass measured it.
+        Assert.All(Parts(Joint, "Cold_Rolled_Diag_Tie#12"), Sub(Brace) Assert.InRange(Brace.StartPoint.z - Struts(0).StartPoint.z, -100, 100))
         Assert.Empty(Joint.Messages)
     End Sub
 
@@ -111,8 +113,8 @@ Public Class RuleRunTests
     ''' other), also when it lies flat.
     ''' </summary>
     <Theory>
-    <InlineData("Z17016", 12, 1800, 4500, "2,10", "19", -1)>
-    <InlineData("Z20017", 3, 600, 9000, "1", "0", 1)>
+    <InlineData("Z17016", 12, 1800, 4500, "2,10", "19", 1)>
+    <InlineData("Z20017", 3, 600, 9000, "1", "0", -1)>
     Public Sub SideRailBracesEveryChosenLevelRolledAsTheTableSays(ByVal Rail As String, ByVal Rails As Integer, ByVal Gap As Integer, ByVal Span As Integer, ByVal Chosen As String, ByVal BraceLevels As String, ByVal Side As Integer)
         Dim Joint As Joint = SideRail(Rail, Rails, Chosen, Gap, Span)
         Assert.Equal(Chosen, Joint.Rule("DiagonalBraceRailLevels").Value)
