@@ -273,6 +273,7 @@ Partial Public Class DiagonalBracesPage
         lvNumPurlins = m_CurrentRule(P_NUMBER_OF_MEMBERS).Value
 
 
+        DiagonalBraceRailLevelsList.Items.Clear()
         For i = 1 To CShort(lvNumPurlins - 1)
             DiagonalBraceRailLevelsList.Items.Add(DatabaseUtilities.GetUPSString(83905) & " " & CStr(i), CheckState.Unchecked)
         Next

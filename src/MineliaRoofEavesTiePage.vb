@@ -86,6 +86,7 @@ Public Class MineliaRoofEavesTiePage
 
             m_CurrentRule.Joint.SaveData(m_CurrentRule)
             m_CurrentRule.Joint.UpdateDrivenConstruction()
+            UpdateDisplay()
         End If
     End Sub
 

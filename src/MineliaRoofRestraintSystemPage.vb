@@ -237,7 +237,8 @@ Public Class MineliaRoofRestraintSystemPage
 
 			Me.m_CurrentRule.Joint.UpdateDrivenConstruction()
 			
-			
+			' The valley check is enabled for the new condition.
+			UpdateDisplay()
 		End If
 
 	End Sub

@@ -219,12 +219,13 @@ Public Class MineliaSideRailDiagonalBraceTopFixingPage
       Exit Sub
     End If
 
-    ' The distance edit's enabled state and the second bitmap depend on this key, but they are
-    ' only recomputed in UpdateDisplay.
+    ' The distance edit's enabled state and the second bitmap depend on this key, so UpdateDisplay
+    ' recomputes them after the rebuild.
     If Me.BracketEdgeDistanceTypeList.stringKey <> m_CurrentRule.Item("BracketPositionDBTF").Value Then
       m_CurrentRule.Item("BracketPositionDBTF").Value = Me.BracketEdgeDistanceTypeList.stringKey
       m_CurrentRule.Joint.SaveData(m_CurrentRule)
       m_CurrentRule.Joint.UpdateDrivenConstruction()
+      Me.UpdateDisplay()
     End If
   End Sub
 

@@ -99,6 +99,17 @@ Public Class PageTests
     End Sub
 
     <Fact>
+    Public Sub AShallowPitchTakesNoValleyCondition()
+        Dim Rule = Roof()
+        Dim Page = Open(Of MineliaRoofRestraintSystemPage)(Rule)
+        Assert.True(Page.Controls("ValleyConditionCheck").Enabled)
+        ' This roof has no straddle purlin, so the run is cancelled and only the page refreshes itself.
+        Pick(Page, "RoofConditionList", "Shallow pitch")
+        Assert.Equal("ShallowPitch", Rule("RoofCondition").Value)
+        Assert.False(Page.Controls("ValleyConditionCheck").Enabled)
+    End Sub
+
+    <Fact>
     Public Sub CantileverOffsetRunsTheJointAgain()
         Dim Rule = Roof(1)
         Type(Open(Of MineliaRoofCantileverSystemPage)(Rule), "CantileverRestraintOffsetEdit", "300")
@@ -125,6 +136,14 @@ Public Class PageTests
         Assert.Equal("RigidFix", Rule("TopFixingLeft").Value)
         Assert.Equal(1, Runs)
         Assert.True(Page.Controls("SettingOutXLeftEdit").Enabled)
+    End Sub
+
+    <Fact>
+    Public Sub BraceLevelsAreListedOnceWhenTheRuleIsSetAgain()
+        Dim Rule = SideRail()
+        Dim Page = Open(Of DiagonalBracesPage)(Rule)
+        Page.CurrentRule = Rule
+        Assert.Equal(2, CType(Page.Controls("DiagonalBraceRailLevelsList"), CheckedListBox).Items.Count)
     End Sub
 
     <Fact>

@@ -24,7 +24,9 @@ Namespace ASBaseLibrary
             End Function
         End Class
 
+        ''' <summary>Qualifies a table name once: a page qualifies its lists for each rule it is given.</summary>
         Public Function AddAstorRulesDSNToTableName(ByVal TableName As String) As String
+            If TableName.StartsWith("AstorRules.") Then Return TableName
             Return "AstorRules." & TableName
         End Function
 
