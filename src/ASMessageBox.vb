@@ -60,6 +60,9 @@ Public Class ASMessageBox
         ' Must run after the captions are set and before ShowDialog, because Paint reads
         ' m_ButtonsLength.
         UpdateDisplay()
+        ' Closing the box from its title bar answers as its last button, as a message box's
+        ' Cancel does.
+        m_ThisResult = If(Button3Text <> "", ASMessageBoxResults.Button3, If(Button2Text <> "", ASMessageBoxResults.Button2, ASMessageBoxResults.Button1))
         m_DisplayForm.ShowDialog()
         m_DisplayForm.Dispose()
         Return m_ThisResult
@@ -178,13 +181,15 @@ Public Class ASMessageBox
         m_Button3.Top = TextBottomLine
 
         ' The button row is centred; with a form 300 wide and a row 255 wide, the first button
-        ' starts about 22 from the left.
+        ' starts about 22 from the left. A hidden button takes no gap after it.
         m_Button1.Left = (m_DisplayForm.Width / 2) - (m_ButtonsLength / 2)
-        m_Button2.Left = m_Button1.Left + m_Button1.Width + GAPBETWEENBUTTONS
-        m_Button3.Left = m_Button2.Left + m_Button2.Width + GAPBETWEENBUTTONS
+        m_Button2.Left = m_Button1.Left + m_Button1.Width + If(m_Button1.Width > 0, GAPBETWEENBUTTONS, 0)
+        m_Button3.Left = m_Button2.Left + m_Button2.Width + If(m_Button2.Width > 0, GAPBETWEENBUTTONS, 0)
 
         e.Graphics.DrawString(Message, StringFont, _
                         SystemBrushes.ControlText, LabelLeft, TOPMARGIN, StringFormat)
+        StringFont.Dispose()
+        StringFormat.Dispose()
 
     End Sub
     Private Shared Sub m_DisplayForm_SizeChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles m_DisplayForm.SizeChanged

@@ -14,5 +14,7 @@ Public Class ASMessageBoxTests
         Assert.Equal(ASMessageBoxResults.Button2, ShowAndClick("Cancel", Shown))
         Assert.Equal({"Apex tie: Reselect / Cancel"}, Shown)
         Assert.Equal(ASMessageBoxResults.Button1, ShowAndClick("Reselect", Shown))
+        ' Closed from its title bar (no button has that caption), the box answers its last button.
+        Assert.Equal(ASMessageBoxResults.Button2, ShowAndClick("Close", Shown))
     End Sub
 End Class
