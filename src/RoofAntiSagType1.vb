@@ -1043,6 +1043,7 @@ Public Class RoofAntiSagType1
             ' CleatSides columns 0 to IntI-1, and a failed row triggers the minimum-angle notice.
             For m_LevelCount = 0 To Me(P_NUMBER_OF_PURLINS).Value - 2
                 SagBarDist = 0
+                DBCreationFlag = True
                 If Me(P_NUMBER_OF_PURLINS).Value = 1 AndAlso m_LevelCount = 0 Then
                     CleatSides(m_LevelCount, 3) = False
                 End If
