@@ -321,11 +321,11 @@ Public Class RoofAntiSagType1
             CRBoltsEB_Role = ConstructionHelpers.ConstructRole(Me(P_EB_FIXING_BOLTS_ROLE_NAME).Value & "#11", eClassType.eBoltType, False)
             Common.EnableBoltAttributes(CRBoltsEB_Role)
 
-            Dim m_Weld As Role
-            m_Weld = ConstructionHelpers.ConstructRole("Weld#12", eClassType.eWeldType, False)
-            m_Weld.Attribute(eAttributeCodes.WeldPreparation) = 1
-            m_Weld.Attribute(eAttributeCodes.WeldContinuity) = 1
-            m_Weld.Attribute(eAttributeCodes.WeldType) = 1
+            Dim WeldRole As Role
+            WeldRole = ConstructionHelpers.ConstructRole("Weld#12", eClassType.eWeldType, False)
+            WeldRole.Attribute(eAttributeCodes.WeldPreparation) = 1
+            WeldRole.Attribute(eAttributeCodes.WeldContinuity) = 1
+            WeldRole.Attribute(eAttributeCodes.WeldType) = 1
 
             Dim Rafters As AstObjectsArr
             Dim EavesBeam As StraightBeam
@@ -580,7 +580,6 @@ Public Class RoofAntiSagType1
                 IntP = IntP + 1
             Loop
 
-            Dim PurlinSectionKey = PurlinSectionName
             Dim MemberTable As OdbcTable
             MemberTable = New OdbcTable
             MemberTable.SetCurrent("AstorRules.UK_SPT_CR_Accessories_Stds")
@@ -623,7 +622,7 @@ Public Class RoofAntiSagType1
             ' used: 5 and 6 are the brace and strut key prefixes, 7 is the maximum restraint strut
             ' spacing, 8 is the brace-level code, 9 and 10 are the strut types, and 11 is the
             ' brace location factor.
-            MemberTable.AddSearchCriteria(1, PurlinSectionKey)
+            MemberTable.AddSearchCriteria(1, PurlinSectionName)
             MemberTable.AddSearchCriteria(2, StdDetails)
             MemberTable.AddSearchCriteria(3, Me("CladdingType").Value)
             MemberTable.Search()
@@ -838,7 +837,7 @@ Public Class RoofAntiSagType1
             Dim MembersTable4 As OdbcTable
             MembersTable4 = New OdbcTable
             MembersTable4.SetCurrent("AstorRules.UK_SPT_CR_Accessories_DiagBrace")
-            MembersTable4.SetCurrentKey("DB_Roof_" & PurlinSectionKey)
+            MembersTable4.SetCurrentKey("DB_Roof_" & PurlinSectionName)
 
             ColdRolledDiagonalBraceTypeA.Initialise(CType(Me, ASRuleBase))
             ' NumberOfRows is the restraint row count IntI, not the NUMBER_OF_ROWS constant.
@@ -984,7 +983,7 @@ Public Class RoofAntiSagType1
             End If
 
             ColdRolledStrutTypeA.Role_Bolts = CRBoltsStrutRole
-            ColdRolledStrutTypeA.Role_Weld = m_Weld
+            ColdRolledStrutTypeA.Role_Weld = WeldRole
 
             ' The eaves tie is set up only when an eaves or ridge beam was selected. It is first
             ' set up against the eaves beam when there is one and set up again for the ridge beam
@@ -1024,7 +1023,7 @@ Public Class RoofAntiSagType1
 
             End If
 
-            Dim Brace As StraightBeam
+            Dim PreviousStrut As StraightBeam
             Dim Strut As StraightBeam
 
             Dim SagBarDist As Double = 0
@@ -1233,14 +1232,14 @@ Public Class RoofAntiSagType1
                 CS.RotateCSAroundZ(Math.PI)
             End If
 
-            'This array keeps the created diagonal braces
-            Dim DiagonalBraces(,) As Object
+            'This array keeps the created struts
+            Dim CreatedStruts(,) As Object
             ' Holds the strut created at each level and row. The next level up takes the one below
-            ' it as its brace argument.
-            ReDim DiagonalBraces(CInt(Me(P_NUMBER_OF_PURLINS).Value - 1), 3)
+            ' it as its previous strut.
+            ReDim CreatedStruts(CInt(Me(P_NUMBER_OF_PURLINS).Value - 1), 3)
 
-            Dim SagUpperBoolLast As Boolean = False
-            Dim PreviousAssymetryFactor As Integer
+            Dim UnpairedPurlinFound As Boolean = False
+            Dim PassStartLevel As Integer
             Dim StraddlePurlinOffset As String = ""
             ' Per level, column 0 is the straddle start offset (0 single, 1 paired, -1 unpaired)
             ' and column 1 is the step to the next level handled. By default every level stands
@@ -1263,7 +1262,7 @@ Public Class RoofAntiSagType1
             If Me(P_ROOF_CONDITION).Value = "ShallowPitch" AndAlso Me("CladdingType").Value = "Restrained" Then 'Shallow Pitch straddle purlin condition logic.
                 LevelIndex = 0
                 While LevelIndex < Me(P_NUMBER_OF_PURLINS).Value - 1
-                    PreviousAssymetryFactor = LevelIndex
+                    PassStartLevel = LevelIndex
                     ' A pair is found, so level LevelIndex builds struts on both purlins and the
                     ' loop skips the second purlin.
                     If CheckTwoPurlinFlangeOrient(Purlins.Item(LevelIndex), Purlins.Item(LevelIndex + 1)) Then
@@ -1277,7 +1276,7 @@ Public Class RoofAntiSagType1
                         StraddlePurlinOffsetIndex(LevelIndex, 1) = 1
                         LevelIndex = LevelIndex + 1
                     Else
-                        SagUpperBoolLast = True
+                        UnpairedPurlinFound = True
                         StraddlePurlinOffsetIndex(LevelIndex, 0) = -1
                         StraddlePurlinOffsetIndex(LevelIndex, 1) = 2
                         StraddlePurlinOffset = DatabaseUtilities.GetGUIString(83938) & " " & CStr(LevelIndex + 1)
@@ -1290,15 +1289,15 @@ Public Class RoofAntiSagType1
                     If LevelIndex = Me(P_NUMBER_OF_PURLINS).Value - 1 Then
                         StraddlePurlinOffsetIndex(LevelIndex - 1, 0) = 0
                         StraddlePurlinOffsetIndex(LevelIndex - 1, 1) = 1
-                        If LevelIndex > 0 AndAlso StraddlePurlinOffsetIndex(PreviousAssymetryFactor, 0) <> -1 Then
-                            StraddlePurlinOffsetIndex(PreviousAssymetryFactor, 0) = 0
-                            StraddlePurlinOffsetIndex(PreviousAssymetryFactor, 1) = 1
+                        If LevelIndex > 0 AndAlso StraddlePurlinOffsetIndex(PassStartLevel, 0) <> -1 Then
+                            StraddlePurlinOffsetIndex(PassStartLevel, 0) = 0
+                            StraddlePurlinOffsetIndex(PassStartLevel, 1) = 1
                         End If
                     End If
                 End While
                 ' Any unpaired purlin past the first cancels the rule, after its level has been
                 ' reported.
-                If SagUpperBoolLast = True Then
+                If UnpairedPurlinFound = True Then
                     Throw New CancelRuleException("Selected purlins' orientation is not suit for the Swallow Pitch")
                 End If
             End If
@@ -1355,7 +1354,7 @@ Public Class RoofAntiSagType1
                     Common.EnableBeamAttributes(DiagonalRole)
                     ColdRolledDiagonalBraceTypeA.RoleObject = DiagonalRole
                     ' Links each row's strut to the strut made at the same row on the level below.
-                    If m_LevelCount > 0 Then Brace = DiagonalBraces(m_LevelCount - 1, m_RowCount)
+                    If m_LevelCount > 0 Then PreviousStrut = CreatedStruts(m_LevelCount - 1, m_RowCount)
                     ' Rows in the first half stagger to -1, the middle row to 0 and the later rows
                     ' to +1. For example, IntI = 2 gives -1 and +1, and IntI = 1 gives 0.
                     If m_RowCount + 1 > (IntI + 1) / 2 Then
@@ -1396,8 +1395,8 @@ Public Class RoofAntiSagType1
                                     If m_LevelCount = Me(P_NUMBER_OF_PURLINS).Value - 1 AndAlso Me(P_IS_RIDGE_EAVES_BEAM).Value = 1 AndAlso Me(P_EAVES_TIE_TYPE).Value <> "EavesTieRBOnly" OrElse Me(P_IS_CANTILEVER).Value = 1 Then
                                         StraddlePurlinOffset = Me(P_EAVES_TIE_POSITION).Value
                                     End If
-                                    ColdRolledStrutTypeA.CreateStrut(StrutDist, CurrentPurlin, SecondPurlin, CS, NewThisPurlinSide, m_LevelCount, CleatSides(m_LevelCount, 3), Strut, Brace, StrutStaggerPosition, m_RowCount, StraddlePurlinOffset, False, False)
-                                    DiagonalBraces(m_LevelCount, m_RowCount) = Strut
+                                    ColdRolledStrutTypeA.CreateStrut(StrutDist, CurrentPurlin, SecondPurlin, CS, NewThisPurlinSide, m_LevelCount, CleatSides(m_LevelCount, 3), Strut, PreviousStrut, StrutStaggerPosition, m_RowCount, StraddlePurlinOffset, False, False)
+                                    CreatedStruts(m_LevelCount, m_RowCount) = Strut
                                     ' The offset side is worked out again for the upper purlin,
                                     ' level m_LevelCount + 1, before its strut is created.
                                     StraddlePurlinOffset = "None"
@@ -1420,8 +1419,8 @@ Public Class RoofAntiSagType1
                                     ElseIf ColdRolledStrutTypeA.StrutOffsetAlongX < 0 Then
                                         StrutStaggerPosition = -1
                                     End If
-                                    ColdRolledStrutTypeA.CreateStrut(StrutDist, CurrentPurlin, SecondPurlin, CS, NewThisPurlinSide, m_LevelCount, CleatSides(m_LevelCount, 3), Strut, Brace, StrutStaggerPosition, m_RowCount, StraddlePurlinOffset, False, False)
-                                    DiagonalBraces(m_LevelCount, m_RowCount) = Strut
+                                    ColdRolledStrutTypeA.CreateStrut(StrutDist, CurrentPurlin, SecondPurlin, CS, NewThisPurlinSide, m_LevelCount, CleatSides(m_LevelCount, 3), Strut, PreviousStrut, StrutStaggerPosition, m_RowCount, StraddlePurlinOffset, False, False)
+                                    CreatedStruts(m_LevelCount, m_RowCount) = Strut
                                 End If
                             Case "SB"
                                 If CleatSides(m_LevelCount, 3) Then 'Cleat exists on the first bay at level 1,2,3
@@ -1441,14 +1440,14 @@ Public Class RoofAntiSagType1
                                     End If
                                     CleatSides(m_LevelCount, m_RowCount) = ColdRolledDiagonalBraceTypeA.CreateDiagonalBrace(StrutDist + FlangeOffset, settingout1, settingout2, CS, CurrentPurlin, SecondPurlin, True)
                                     If CleatSides(m_LevelCount, 3) Then
-                                        ColdRolledStrutTypeA.CreateStrut(StrutDist + FlangeOffset, CurrentPurlin, SecondPurlin, CS, NewThisPurlinSide, m_LevelCount, CleatSides(m_LevelCount, 3), Strut, Brace, StrutStaggerPosition, m_RowCount, "None", False, False)
-                                        DiagonalBraces(m_LevelCount, m_RowCount) = Strut
+                                        ColdRolledStrutTypeA.CreateStrut(StrutDist + FlangeOffset, CurrentPurlin, SecondPurlin, CS, NewThisPurlinSide, m_LevelCount, CleatSides(m_LevelCount, 3), Strut, PreviousStrut, StrutStaggerPosition, m_RowCount, "None", False, False)
+                                        CreatedStruts(m_LevelCount, m_RowCount) = Strut
                                     End If
                                 End If
                                 ' A sag-bar level with no brace directly above a braced level gets
                                 ' a closing strut on this purlin alone.
                                 If m_LevelCount > 0 AndAlso CleatSides(m_LevelCount, 3) = False AndAlso CleatSides(m_LevelCount - 1, 3) Then
-                                    ColdRolledStrutTypeA.CreateStrut(StrutDist + FlangeOffset, CurrentPurlin, Nothing, CS, False, m_LevelCount, False, Strut, Brace, StrutStaggerPosition, m_RowCount, "None", False, True)
+                                    ColdRolledStrutTypeA.CreateStrut(StrutDist + FlangeOffset, CurrentPurlin, Nothing, CS, False, m_LevelCount, False, Strut, PreviousStrut, StrutStaggerPosition, m_RowCount, "None", False, True)
                                 End If
 
                                 'sagbars creation
@@ -1641,7 +1640,7 @@ Public Class RoofAntiSagType1
     ''' </summary>
     Protected Overridable Function SetupCS(ByVal FirstPurlin As StraightBeam, ByVal IsCantilever As Integer, ByRef Rafters As AstObjectsArr) As CS3d
         Dim CS As CS3d = New CS3dClass
-        Dim BeamWic As StraightBeam = Rafters.Item(0)
+        Dim FirstRafter As StraightBeam = Rafters.Item(0)
         Dim RafterObj As StraightBeam
         If Rafters.Count > 1 Then
             RafterObj = Rafters.Item(1)
@@ -1656,7 +1655,7 @@ Public Class RoofAntiSagType1
         ZVector.Normalize()
 
         Dim Pt1 As Point3d = New Point3dClass
-        Dim Pt2 As Point3d = GeometryHelpers.CrossSectionCentre(BeamWic, eBeamEnd.eBeamEnd_E)
+        Dim Pt2 As Point3d = GeometryHelpers.CrossSectionCentre(FirstRafter, eBeamEnd.eBeamEnd_E)
         Pt1.setFrom(Pt2)
         Pt1.TransformBy(firstpurlincs.Matrix3d.Inverse)
         ' Pt1 holds the rafter centre in the purlin's own frame. When it lies on the positive-z
@@ -1708,7 +1707,7 @@ Public Class RoofAntiSagType1
                 CS.Origin = pt3
                 Rafters = ThisJoint.CreateObjectsArray()
                 Rafters.Add(RafterObj)
-                Rafters.Add(BeamWic)
+                Rafters.Add(FirstRafter)
             End If
             ' The span is measured between the two rafter planes whichever one holds the origin.
             ' For cantilevers it is left to CantileverValidations.
@@ -1736,7 +1735,7 @@ Public Class RoofAntiSagType1
     ''' </summary>
     Protected Overridable Function SetupCS(ByVal FirstPurlin As StraightBeam, ByVal SecondPurlin As StraightBeam, ByVal IsCantilever As Integer, ByRef Rafters As AstObjectsArr) As CS3d
         Dim cs1 As CS3d = New CS3dClass
-        Dim BeamWic As StraightBeam = Rafters.Item(0)
+        Dim FirstRafter As StraightBeam = Rafters.Item(0)
         Dim RafterObj As StraightBeam
         If Rafters.Count > 1 Then
             RafterObj = Rafters.Item(1)
@@ -1756,7 +1755,7 @@ Public Class RoofAntiSagType1
         ZVector.Normalize()
 
         Dim Pt1 As Point3d = New Point3dClass
-        Dim Pt2 As Point3d = GeometryHelpers.CrossSectionCentre(BeamWic, eBeamEnd.eBeamEnd_E)
+        Dim Pt2 As Point3d = GeometryHelpers.CrossSectionCentre(FirstRafter, eBeamEnd.eBeamEnd_E)
         Pt1.setFrom(Pt2)
         Pt1.TransformBy(cs.Matrix3d.Inverse)
         If Pt1.z > 0 Then
@@ -1832,7 +1831,7 @@ Public Class RoofAntiSagType1
                 cs1.Origin = pt
                 Rafters = ThisJoint.CreateObjectsArray()
                 Rafters.Add(RafterObj)
-                Rafters.Add(BeamWic)
+                Rafters.Add(FirstRafter)
             End If
             Pl.CreateFromPointAndNormal(Pt2, YVector)
             Dim CantileverPoint As Point3d = New Point3dClass
@@ -2052,26 +2051,26 @@ Public Class RoofAntiSagType1
         Dim Pos(Members.Count - 1) As Double
         Dim SuTransfMatrix As Matrix3d = New Matrix3d
         Dim Member As StraightBeam
-        Dim Rightmost As Double = Double.MaxValue
-        Dim RightImember As StraightBeam
+        Dim LowestZ As Double = Double.MaxValue
+        Dim ReferenceMember As StraightBeam
         Dim center As Point3d = New Point3d
         For Each Member In Members
             center = GeometryHelpers.CrossSectionCentre(Member)
-            If center.z < Rightmost Then
-                Rightmost = center.z
-                RightImember = Member
+            If center.z < LowestZ Then
+                LowestZ = center.z
+                ReferenceMember = Member
             End If
         Next Member
 
         ' Supermember center
         Dim supercenter As CS3d
         supercenter = New CS3d
-        supercenter.Origin = GeometryHelpers.CrossSectionCentre(RightImember)
+        supercenter.Origin = GeometryHelpers.CrossSectionCentre(ReferenceMember)
 
         ' Transformation matrix
-        SuTransfMatrix = RightImember.getSysCSMid.Matrix3d
+        SuTransfMatrix = ReferenceMember.getSysCSMid.Matrix3d
 
-        ' Sort Purlins based on their rightmost point
+        ' Sort Purlins by their distance across the reference member
 
         Dim RealPos As Point3d = New Point3d
 
