@@ -914,7 +914,7 @@ Public Class SideRailAntiSagType1
 			ColdRolledStrutTypeA.MemberThickness = m_SideRailThickness
 			ColdRolledStrutTypeA.MemberGuageLine1 = m_SideRailGuageLine1
 			ColdRolledStrutTypeA.MemberGuageLine2 = m_SideRailGuageLine2
-			ColdRolledStrutTypeA.NumberOfMembers = CType(m_NumberOfSideRails, Short)
+			ColdRolledStrutTypeA.NumberOfMembers = m_NumberOfSideRails
 
 
 			'Strut Bolts for side rails
@@ -1068,8 +1068,8 @@ Public Class SideRailAntiSagType1
 			EndAtProjLocalY.orthoProject(pNewProjPlane)
 
 			' Projecting the far column centre onto the plane through column A's start, normal to
-			' the rail axis, leaves only the separation along the rail. The swap below does not
-			' change this, because the plane is rebuilt through the original start first.
+			' the rail axis, leaves only the separation along the rail. The column swap above does
+			' not change this, because the plane is rebuilt through the original start first.
 			Me.Item(P_SIDE_RAIL_BAY_SPAN).Value = EndAtProjLocalY.DistanceTo(pFarEnd)
 
 			Select Case Item(P_STRUT_SYSTEM_TYPE).Value
@@ -1164,7 +1164,7 @@ Public Class SideRailAntiSagType1
 			Call Common.EnableBoltAttributes(m_DiagonalBraceBoltsRole)
 
 			'reading levels from combo
-			Dim strDBRailLevels As String = New String("")
+			Dim strDBRailLevels As String = ""
 
 			strDBRailLevels = CType(Me.Item(P_DIAGONAL_BRACE_RAIL_LEVELS).Value, String)
 			Dim strLevelText() As String
@@ -1363,11 +1363,11 @@ Public Class SideRailAntiSagType1
 			ApplicationPrompt = CType(m_JointDialogCaption, Integer)
 
 			Dialogs.MainTitle = CType(m_JointDialogCaption, Integer)
-			Dialogs.FirstPageBitmap = CType(20954, Integer)
+			Dialogs.FirstPageBitmap = 20954
 
-			Dialogs.Add(New StrutSystemPage, CType(83771, Integer))
-			Dialogs.Add(New DiagonalBracesPage, CType(83901, Integer))
-			Dialogs.Add(New MineliaSideRailDiagonalBraceTopFixingPage, CType(83915, Integer))
+			Dialogs.Add(New StrutSystemPage, 83771)
+			Dialogs.Add(New DiagonalBracesPage, 83901)
+			Dialogs.Add(New MineliaSideRailDiagonalBraceTopFixingPage, 83915)
 
 			MyBase.GetUserPages(pagesRet, pPropSheetData)
 		Catch ex As Exception
@@ -1603,8 +1603,7 @@ Public Class SideRailAntiSagType1
 			DBOffsetZVector.Multiply((m_SettingOutYCleat - 4) * (-1))
 			DBCS.RotateCSAroundX(PI / 2)
 			SecondSupportsCount += 1
-			' The two double braces fill columns 1 and 2 of m_IsSingleDiagonalBrace for this
-			' level.
+			' Both double braces report into column 1 of m_IsSingleDiagonalBrace for this level.
 			m_IsSingleDiagonalBrace(Me.m_LevelCount, SecondSupportsCount) = CreateBrace(DBStartPoint, DBEndPoint, DBCS, SysCS, "DoubleBrace", -1, 0.0, TopRail, SecondSupportsCount, IsBrace, TopRail)
 			DBCS.RotateCSAroundX(-PI / 2)
 
@@ -1882,7 +1881,7 @@ Public Class SideRailAntiSagType1
 		VOffsetVectorY.setFrom(SysCS.YAxis)
 		VOffsetVectorY.Normalize()
 
-		Dim distBetweenPoints As Double = 0.0
+		Dim braceRollAngle As Double = 0.0
 		Dim drawFarRail As Boolean = False
 
 		' For RailCleat the offsets come from the DB/FB table fields read in CreateMyObjects.
@@ -1902,9 +1901,9 @@ Public Class SideRailAntiSagType1
 			m_DiagonalBraceOffset_Z_RailCleat = CType(m_FBOffsetfromRefHoles, Single)
 
 			If m_DBOrientationWithColumn = 1 Then
-				distBetweenPoints = -PI / 2
+				braceRollAngle = -PI / 2
 			Else
-				distBetweenPoints = PI / 2
+				braceRollAngle = PI / 2
 			End If
 
 			If m_FBRefHoles > 1 Then
@@ -1945,10 +1944,10 @@ Public Class SideRailAntiSagType1
 		Dim BraceCleatHoleCS As New CS3d
 		Dim BraceCleatHoles As AstObjectsArr = ThisJoint.CreateObjectsArray
 
-		' distBetweenPoints is +-PI / 2 only for RailCleat and 0 otherwise, so other fixings get no
+		' braceRollAngle is +-PI / 2 only for RailCleat and 0 otherwise, so other fixings get no
 		' extra roll. The rotation is reversed straight after the beam is created, so CS ends in
 		' the orientation it arrived with.
-		CS.RotateCSAroundY(distBetweenPoints)
+		CS.RotateCSAroundY(braceRollAngle)
 
 		If LeftOrRight < 0 Then
 			m_DiagonalBraceRole = ConstructRole(Me.Item(P_DIAGONAL_BRACE_ROLE_NAME).Value & "#12" & m_LevelCount & CurrentRow & 1, eClassType.BeamRole)
@@ -1962,7 +1961,7 @@ Public Class SideRailAntiSagType1
 		' level 2, row 1, left gives "#12211".
 		BraceMember = ThisJoint.CreateStraightBeam(BraceSectionType, BraceSectionName, m_DiagonalBraceRole, StartPoint, EndPoint, CS)
 
-		CS.RotateCSAroundY(-distBetweenPoints)
+		CS.RotateCSAroundY(-braceRollAngle)
 
 		BraceMember.Material = Me.Item(P_DIAGONAL_BRACE_MATERIAL).Value
 		BraceMember.Coating = Me.Item(P_DIAGONAL_BRACE_COATING).Value
@@ -2045,10 +2044,10 @@ Public Class SideRailAntiSagType1
 			Dim pCleatHoleCS As New CS3d
 			pCleatHoleCS.Matrix3d = SysCS.Matrix3d
 
-			Dim pTitlePt As New Point3d
-			pTitlePt.setFrom(SysCS.Origin)
+			Dim pCleatHoleOrigin As New Point3d
+			pCleatHoleOrigin.setFrom(SysCS.Origin)
 
-			pCleatHoleCS.Origin = pTitlePt
+			pCleatHoleCS.Origin = pCleatHoleOrigin
 
 			CreateBraceCleat(cleatPoint, pCleatHoleCS, Nothing, drawFarRail, False)
 			If shiftAwayFromRail Then
@@ -2063,11 +2062,11 @@ Public Class SideRailAntiSagType1
 
 		ElseIf TopFixType = "RailCleatMid" Then
 
-			Dim StartPoint_1 As New Point3d
+			Dim midCleatPoint As New Point3d
 
-			StartPoint_1.setFrom(EndPoint)
+			midCleatPoint.setFrom(EndPoint)
 
-			CreateBraceCleat(StartPoint_1, SysCS, Support, True, False)
+			CreateBraceCleat(midCleatPoint, SysCS, Support, True, False)
 			BraceBolt.BindingLengthAddition = 5.0
 
 		ElseIf TopFixType = "RigidFix" Then
@@ -2172,7 +2171,7 @@ Public Class SideRailAntiSagType1
 			'Create a rigid fix cleat
 
 			BraceBolt.BindingLengthAddition = 5.0
-			Dim StrutProfileHeight As Double
+			Dim SupportProfileHeight As Double
 			' BracketFlush always resets the edge distance to 25. StandardGaugeLine stores height
 			' / 4, for example 200 / 4 = 50. UserGaugeLine gives height / 2 - edge, for example
 			' 100 - 25 = 75. Any other value leaves bracketOffset at 0.
@@ -2181,12 +2180,12 @@ Public Class SideRailAntiSagType1
 					Me.Item(P_BRACKET_EDGE_DISTANCE).Value = 25
 					bracketOffset = Me.Item(P_BRACKET_EDGE_DISTANCE).Value
 				Case "StandardGaugeLine"
-					StrutProfileHeight = Support.getProfType.getGeometricalData(eProfCommonData.PROF_SECT_HEIGHT)
-					Me.Item(P_BRACKET_EDGE_DISTANCE).Value = (StrutProfileHeight / 4.0)
+					SupportProfileHeight = Support.getProfType.getGeometricalData(eProfCommonData.PROF_SECT_HEIGHT)
+					Me.Item(P_BRACKET_EDGE_DISTANCE).Value = (SupportProfileHeight / 4.0)
 					bracketOffset = Me.Item(P_BRACKET_EDGE_DISTANCE).Value
 				Case "UserGaugeLine"
-					StrutProfileHeight = Support.getProfType.getGeometricalData(eProfCommonData.PROF_SECT_HEIGHT)
-					bracketOffset = (StrutProfileHeight / 2.0) - Me.Item(P_BRACKET_EDGE_DISTANCE).Value
+					SupportProfileHeight = Support.getProfType.getGeometricalData(eProfCommonData.PROF_SECT_HEIGHT)
+					bracketOffset = (SupportProfileHeight / 2.0) - Me.Item(P_BRACKET_EDGE_DISTANCE).Value
 				Case "UserEdge"
 					bracketOffset = Me.Item(P_BRACKET_EDGE_DISTANCE).Value
 			End Select
@@ -2258,23 +2257,23 @@ Public Class SideRailAntiSagType1
 
 					' The bolt grip is fixed at 6 + the rail thickness. Example: thickness 2 gives
 					' 8.
-					Dim NonRestrainedBrace As Bolt
-					NonRestrainedBrace = ThisJoint.CreateBoltInfinitMid(ConstructRole(CType(Item(P_STRUT_BOLTS_ROLE_NAME).Value & "#2", String), eClassType.Bolt, True), _
+					Dim NonRestrainedBraceBolt As Bolt
+					NonRestrainedBraceBolt = ThisJoint.CreateBoltInfinitMid(ConstructRole(CType(Item(P_STRUT_BOLTS_ROLE_NAME).Value & "#2", String), eClassType.Bolt, True), _
 													CType(Item(P_STRUT_BOLTS_GRADE).Value, String), Item(P_STRUT_BOLTS_TYPE).Value, _
 													0, 0, 1.0, 1.0, m_StrutBoltsDiameter, BraceCS)
 
-					NonRestrainedBrace.BoltSet = Item(P_STRUT_BOLTS_ASSEMBLY).Value
-					NonRestrainedBrace.SetHoleTolerance(2, True)
+					NonRestrainedBraceBolt.BoltSet = Item(P_STRUT_BOLTS_ASSEMBLY).Value
+					NonRestrainedBraceBolt.SetHoleTolerance(2, True)
 
 					Dim pBracCollection As AstObjectsArr
 
 					pBracCollection = ThisJoint.CreateObjectsArray
 					pBracCollection.Add(TopSideRail)
-					NonRestrainedBrace.Connect(pBracCollection, eAssembleLocation.SITE_)
+					NonRestrainedBraceBolt.Connect(pBracCollection, eAssembleLocation.SITE_)
 
-					NonRestrainedBrace.BindingLength = 6.0 + m_SideRailThickness
+					NonRestrainedBraceBolt.BindingLength = 6.0 + m_SideRailThickness
 
-					ResultObjects.Add(NonRestrainedBrace)
+					ResultObjects.Add(NonRestrainedBraceBolt)
 				End If
 			End If
 
@@ -2534,8 +2533,8 @@ Public Class SideRailAntiSagType1
 
 		Dim bResult As Boolean
 
-		Dim strDummy As String = New String("")
-		Dim sectionCode As String = New String("")
+		Dim strDummy As String = ""
+		Dim sectionCode As String = ""
 		Dim sectionClass As String
 
 		pProfileType.getSectionClass(strDummy, sectionCode, sectionClass)
@@ -2563,22 +2562,22 @@ Public Class SideRailAntiSagType1
 	''' replaced by a new array.
 	''' </summary>
 	Private Sub SortingRails(ByRef Members As AstObjectsArr)
-		Dim Extrados As StraightBeam()
-		ReDim Extrados(Members.Count - 1)
+		Dim SortedRails As StraightBeam()
+		ReDim SortedRails(Members.Count - 1)
 		Dim Heights As Double()
 		ReDim Heights(Members.Count - 1)
 
 		'Create global xy plane for vertical comparison
-		Dim GoalPlane As New plane
-		GoalPlane.CreateFromPointAndNormal(ConstructPoint3d(0.0, 0.0, 0.0), ConstructVector3d(0.0, 0.0, 1.0))
+		Dim GlobalXYPlane As New plane
+		GlobalXYPlane.CreateFromPointAndNormal(ConstructPoint3d(0.0, 0.0, 0.0), ConstructVector3d(0.0, 0.0, 1.0))
 
 		'Extract vertical position of each rail's centre and fill the relative arrays
-		Dim TempMember As Point3d = New Point3d
+		Dim RailMidPoint As Point3d = New Point3d
 		Dim Counter As Integer
 		For Counter = 0 To Members.Count - 1
-			TempMember = Members(Counter).getSysCSMid.Origin
-			Heights(Counter) = CType(TempMember.z, Double)
-			Extrados(Counter) = CType(Members(Counter), StraightBeam)
+			RailMidPoint = Members(Counter).getSysCSMid.Origin
+			Heights(Counter) = RailMidPoint.z
+			SortedRails(Counter) = CType(Members(Counter), StraightBeam)
 		Next Counter
 
 		'Sort rail elevations and members depending on vertical positions
@@ -2594,15 +2593,15 @@ Public Class SideRailAntiSagType1
 					Heights(Counter1) = Heights(Counter) - Heights(Counter1)
 					Heights(Counter) = Heights(Counter) - Heights(Counter1)
 
-					Scrap = Extrados(Counter)
-					Extrados(Counter) = Extrados(Counter1)
-					Extrados(Counter1) = Scrap
+					Scrap = SortedRails(Counter)
+					SortedRails(Counter) = SortedRails(Counter1)
+					SortedRails(Counter1) = Scrap
 				End If
 			Next Counter1
 		Next Counter
 		Members = ThisJoint.CreateObjectsArray
-		For Counter = 0 To Extrados.Length - 1
-			Members.Add(Extrados(Counter))
+		For Counter = 0 To SortedRails.Length - 1
+			Members.Add(SortedRails(Counter))
 		Next Counter
 	End Sub
 End Class
