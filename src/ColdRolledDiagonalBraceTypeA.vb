@@ -275,7 +275,6 @@ Friend Class ColdRolledDiagonalBraceTypeA
             Vect.TransformBy(BraceCS.Matrix3d)
             Pt1.Add(Vect)
             BraceCS.RotateCSAroundY(-Math.PI / 2)
-            Dim SideBraceCS As New DSCGEOMCOMLib.CS3d
             If IsBrace = True AndAlso m_4HolesMayReqd = True AndAlso m_MidSettingOutOffset < 0 Then
                 CreateBoltAtDDB(SystemCS, BottomMember, Ptx)
             End If
@@ -340,7 +339,7 @@ Friend Class ColdRolledDiagonalBraceTypeA
             End If
         End If
 
-        Dim RoleVect As New DSCGEOMCOMLib.Vector3d
+        Dim CutVect As New DSCGEOMCOMLib.Vector3d
         Dim Brace As AstSTEELAUTOMATIONLib.StraightBeam
 
         ' Half a turn about Y flips the section for an inverted level. The second rotation undoes
@@ -361,21 +360,21 @@ Friend Class ColdRolledDiagonalBraceTypeA
         PointCut.setFrom(BraceStartPoint)
         ' Each cut plane sits at the brace end, moved along the brace X axis by the shorten value.
         ' A negative value moves it backwards and, after normalising, also reverses the normal.
-        RoleVect.setFrom(Brace.getSysCSStart.XAxis)
-        RoleVect.Normalize()
-        RoleVect.Multiply(BraceEnd1Shorten)
-        PointCut.Add(RoleVect)
-        RoleVect.Normalize()
-        PlaneCut.CreateFromPointAndNormal(PointCut, RoleVect)
+        CutVect.setFrom(Brace.getSysCSStart.XAxis)
+        CutVect.Normalize()
+        CutVect.Multiply(BraceEnd1Shorten)
+        PointCut.Add(CutVect)
+        CutVect.Normalize()
+        PlaneCut.CreateFromPointAndNormal(PointCut, CutVect)
         ' Shortenings go into ResultObjects so they are handed to the joint together with the
         ' brace.
         m_ThisRule.ResultObjects.Add(Brace.addBeamShortening(AstSTEELAUTOMATIONLib.eBeamEnd.kStart, PlaneCut))
         PointCut.setFrom(BraceEndPoint)
-        RoleVect.setFrom(Brace.getSysCSStart.XAxis)
-        RoleVect.Normalize()
-        RoleVect.Multiply(BraceEnd2Shorten)
-        PointCut.Add(RoleVect)
-        PlaneCut.CreateFromPointAndNormal(PointCut, RoleVect)
+        CutVect.setFrom(Brace.getSysCSStart.XAxis)
+        CutVect.Normalize()
+        CutVect.Multiply(BraceEnd2Shorten)
+        PointCut.Add(CutVect)
+        PlaneCut.CreateFromPointAndNormal(PointCut, CutVect)
         m_ThisRule.ResultObjects.Add(Brace.addBeamShortening(AstSTEELAUTOMATIONLib.eBeamEnd.kEnd, PlaneCut))
         m_ThisRule.ResultObjects.Add(Brace)
         ' Only end-row braces are bolted to the rafter. The CS is turned back a quarter turn and
@@ -390,7 +389,7 @@ Friend Class ColdRolledDiagonalBraceTypeA
             Dim ObjArr As AstSTEELAUTOMATIONLib.AstObjectsArr
             ObjArr = m_Joint.CreateObjectsArray
             ObjArr.Add(Brace)
-            BoltStart.Connect(ObjArr, 0)
+            BoltStart.Connect(ObjArr, AstSTEELAUTOMATIONLib.eAssembleLocation.SITE_)
             ' The grip is extended by the rafter's profile width because the bolt connects only
             ' the brace.
             BoltStart.BindingLengthAddition = SupportMember.getProfType.getGeometricalData(AstSTEELAUTOMATIONLib.eProfCommonData.kWidth)
@@ -410,18 +409,18 @@ Friend Class ColdRolledDiagonalBraceTypeA
     ''' using the strut bolt settings.
     ''' </summary>
     Friend Shared Sub CreateBoltAtDDB(ByVal BoltCS As DSCGEOMCOMLib.CS3d, ByRef BottomMember As AstSTEELAUTOMATIONLib.StraightBeam, ByVal BraceStPt As DSCGEOMCOMLib.Point3d)
-        Dim BoltCs_2 As New DSCGEOMCOMLib.CS3d
-        BoltCs_2.Matrix3d = BoltCS.Matrix3d
+        Dim BottomBoltCS As New DSCGEOMCOMLib.CS3d
+        BottomBoltCS.Matrix3d = BoltCS.Matrix3d
 
         Dim BoltOriginPt As New DSCGEOMCOMLib.Point3d
         BoltOriginPt.setFrom(BraceStPt)
-        BoltCs_2.Origin = BoltOriginPt
+        BottomBoltCS.Origin = BoltOriginPt
         ' Raising by Offset_Z undoes the drop applied when the start point was computed.
-        BoltCs_2.TranslateCS(ConstructionHelpers.ConstructVector3d(0, 0, m_Offset_Z))
-        BoltCs_2.RotateCSAroundX(-Math.PI / 2)
+        BottomBoltCS.TranslateCS(ConstructionHelpers.ConstructVector3d(0, 0, m_Offset_Z))
+        BottomBoltCS.RotateCSAroundX(-Math.PI / 2)
 
         Dim BottomBolt As AstSTEELAUTOMATIONLib.Bolt
-        Dim FBBoltRoleName As String = New String("")
+        Dim FBBoltRoleName As String = ""
         If m_IsFBCleat = True Then
             FBBoltRoleName = m_ThisRule.Item("StrutBoltsModelRoleName").Value + "#8"
         Else
@@ -430,7 +429,7 @@ Friend Class ColdRolledDiagonalBraceTypeA
 
         ' The strut pitch and the magnitude of MidSettingOutOffset fill the two arguments that are
         ' zero for the rafter bolt. The sign of the offset only chose the side.
-        BottomBolt = m_Joint.CreateBoltInfinitMid(ConstructionHelpers.ConstructRole(FBBoltRoleName, AstSTEELAUTOMATIONLib.eClassType.kAstBolt, True), m_ThisRule.Item("StrutBoltsGrade").Value, m_ThisRule.Item("StrutBoltsType").Value, m_StrutHolesPitchAlong, Math.Abs(m_MidSettingOutOffset), 1, 1, CDbl(m_StrutBoltsDiameter), BoltCs_2)
+        BottomBolt = m_Joint.CreateBoltInfinitMid(ConstructionHelpers.ConstructRole(FBBoltRoleName, AstSTEELAUTOMATIONLib.eClassType.kAstBolt, True), m_ThisRule.Item("StrutBoltsGrade").Value, m_ThisRule.Item("StrutBoltsType").Value, m_StrutHolesPitchAlong, Math.Abs(m_MidSettingOutOffset), 1, 1, CDbl(m_StrutBoltsDiameter), BottomBoltCS)
         Dim ObjArr As AstSTEELAUTOMATIONLib.AstObjectsArr
         ObjArr = m_Joint.CreateObjectsArray
         If m_IsFBCleat = True Then
@@ -439,7 +438,7 @@ Friend Class ColdRolledDiagonalBraceTypeA
         ObjArr.Add(BottomMember)
         BottomBolt.BoltSet = m_ThisRule.Item("StrutBoltsAssembly").Value
         BottomBolt.SetHoleTolerance(2, True)
-        BottomBolt.Connect(ObjArr, 0)
+        BottomBolt.Connect(ObjArr, AstSTEELAUTOMATIONLib.eAssembleLocation.SITE_)
         ' With a cleat, the extra grip is added to the computed length. Without one, the binding
         ' length is fixed at 6 plus the member thickness.
         If m_IsFBCleat = True Then

@@ -33,7 +33,7 @@ Partial Friend Class ColdRolledEavesTieTypeA
         Dim BoltedParts As AstObjectsArr = m_Joint.CreateObjectsArray
         BoltedParts.Add(Cleat)
         BoltedParts.Add(Member)
-        CleatBolt.Connect(BoltedParts, 0)
+        CleatBolt.Connect(BoltedParts, eAssembleLocation.SITE_)
         CleatBolt.BindingLengthAddition = MemberThickness
         CreatedObjects.Add(CleatBolt)
         ColdRolledStrutTypeA.CreateHoles(Member, BoltCS, "Round", 1, 1, 0, 0, BoltDiameter, CreatedObjects)

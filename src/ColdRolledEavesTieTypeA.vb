@@ -323,7 +323,7 @@ Partial Friend Class ColdRolledEavesTieTypeA
     ''' eaves tie row that supplies the bracket geometry and bolt sizes.
     ''' </summary>
     Friend Shared Sub Initialise(ByRef CurrentRule As AstRALNELIXRuleBase, ByRef EavesBeam As AstSTEELAUTOMATIONLib.StraightBeam)
-        Dim MailStmp As String
+        Dim EavesBeamSectionName As String
         Dim KeyObject As Object
         Dim CrossSectionTable As OdbcTable
 
@@ -334,13 +334,13 @@ Partial Friend Class ColdRolledEavesTieTypeA
         CrossSectionTable = New OdbcTable
         CrossSectionTable.SetCurrent("AstorRules.UK_SPT_CR_Accessories")
 
-        MailStmp = EavesBeam.getProfType.getSectionName
+        EavesBeamSectionName = EavesBeam.getProfType.getSectionName
         Dim l_eSectionClass As String
-        Dim l_sSectionGroupName As String = New String("")
-        Dim l_sSectionName As String = New String("")
+        Dim l_sSectionGroupName As String = ""
+        Dim l_sSectionName As String = ""
         EavesBeam.getProfType.getSectionClass(l_sSectionGroupName, l_sSectionName, l_eSectionClass)
         CrossSectionTable.AddSearchCriteria(1, l_eSectionClass)
-        CrossSectionTable.AddSearchCriteria(2, MailStmp)
+        CrossSectionTable.AddSearchCriteria(2, EavesBeamSectionName)
         CrossSectionTable.AddSearchCriteria(3, m_Rule.ManufacturerName)
         ' Only rows whose column 12 equals 1 are matched.
         CrossSectionTable.AddSearchCriteria(12, 1)
@@ -396,8 +396,8 @@ Partial Friend Class ColdRolledEavesTieTypeA
         Dim SpecialPart As AstSTEELAUTOMATIONLib.SpecialPart
         Dim EavesTie As StraightBeam
         Dim FBCleat As StraightBeam
-        Dim TempPoint As New Point3d
-        Dim EaveTiePointFrom As New Point3d
+        Dim TieStartPoint As New Point3d
+        Dim TieEndPoint As New Point3d
 
         Dim MainCS As New CS3d
         MainCS.Matrix3d = SystemCS.Matrix3d
@@ -407,10 +407,10 @@ Partial Friend Class ColdRolledEavesTieTypeA
         MainCS.TranslateCS(ConstructVector3d(SettingOut + m_StrutOffsetAlongX, 0, 0))
 
         Dim PurlinAxesCs As New CS3d
-        PurlinAxesCs = CType(EavesBeam.getSysCSStart(), CS3d)
+        PurlinAxesCs = EavesBeam.getSysCSStart()
         SetMirrCS(EavesBeam, PurlinAxesCs)
 
-        ' The origin is placed on the bottom flange tip surface. The Y offset at 402 is then
+        ' The origin is placed on the bottom flange tip surface. The Y offset below is then
         ' measured from there by the web bend distance plus the beam thickness.
         PurlinAxesCs.Origin = EavesBeam.BeamRefAxis(AstSTEELAUTOMATIONLib.eProfRefAxis.BottomFlangeTipSurface, New Vector3d)
 
@@ -437,15 +437,15 @@ Partial Friend Class ColdRolledEavesTieTypeA
 
             Case EAVES_TIE_RESTRAINT_BRACKET, EAVES_TIE_RESTRAINT_BRACKET_ONLY
                 ' The restraint bracket carries two tie bolts at a pitch of 40. The same value
-                ' lengthens the start trim at 555.
+                ' lengthens the tie's start trim.
                 RestraintBracketBoltsPosCS = 40
 
                 RestraintBracketBolts = 2
 
-                ' The tie start point is taken before the setout shift at 422. It is therefore
+                ' The tie start point is taken before the setout shift below. It is therefore
                 ' measured from the web bend position, not from the bracket origin.
-                TempPoint.setFrom(ConstructPoint3d(m_EB_TIE_POSITION_X * m_EavesTiePosistion, m_EB_TIE_POSITION_Y, m_EB_TIE_POSITION_Z + m_EavesBeamGaugeLine2 + m_EB_CLEAT_VERTICAL_GAP))
-                TempPoint.TransformBy(PurlinAxesCs.Matrix3d)
+                TieStartPoint.setFrom(ConstructPoint3d(m_EB_TIE_POSITION_X * m_EavesTiePosistion, m_EB_TIE_POSITION_Y, m_EB_TIE_POSITION_Z + m_EavesBeamGaugeLine2 + m_EB_CLEAT_VERTICAL_GAP))
+                TieStartPoint.TransformBy(PurlinAxesCs.Matrix3d)
 
                 PurlinAxesCs.TranslateCS(ConstructVector3d(m_EB_CLEAT_SETOUT_DISTANCE * m_EavesTiePosistion, 0, m_EB_CLEAT_VERTICAL_GAP))
 
@@ -463,8 +463,8 @@ Partial Friend Class ColdRolledEavesTieTypeA
                 CreatedObjects.Add(SpecialPart)
                 CreatedObjectBoltedSet.Add(SpecialPart)
 
-                ' This moves to the flange gauge line for the flange bolts. 464 reverses this Y
-                ' shift and then moves up to the web bolt level.
+                ' This moves to the flange gauge line for the flange bolts. The shift after those
+                ' bolts reverses this Y shift and then moves up to the web bolt level.
                 PurlinAxesCs.TranslateCS(ConstructVector3d(0, m_EavesBeamGaugeLineFlange - (m_EB_WEB_BEND_DISTANCE + m_EavesBeamThickness), 0))
 
                 Dim ChangeRestraintBracketPitchAlong As Boolean = False
@@ -488,12 +488,12 @@ Partial Friend Class ColdRolledEavesTieTypeA
 
                 RestraintBolts.SetHoleTolerance(2, True)
 
-                ' The same beam-and-bracket set is reused for the web bolts at 482.
+                ' The same beam-and-bracket set is reused for the web bolts below.
                 Dim BoltingParts As AstObjectsArr = m_Joint.CreateObjectsArray
                 BoltingParts.Add(EavesBeam)
                 BoltingParts.Add(SpecialPart)
 
-                RestraintBolts.Connect(BoltingParts, 0)
+                RestraintBolts.Connect(BoltingParts, eAssembleLocation.SITE_)
 
                 CreatedObjects.Add(RestraintBolts)
                 PurlinAxesCs.TranslateCS(ConstructVector3d(0, m_EB_WEB_BEND_DISTANCE + m_EavesBeamThickness - m_EavesBeamGaugeLineFlange, m_EavesBeamGaugeLine1 + m_EavesBeamGaugeLine2 / 2 - m_EB_CLEAT_VERTICAL_GAP))
@@ -501,8 +501,8 @@ Partial Friend Class ColdRolledEavesTieTypeA
                 ' rather than the flange.
                 PurlinAxesCs.RotateCSAroundX(Math.PI / 2)
 
-                ' This is the same temporary swap for the web bolt group. Keep the restore at 473,
-                ' or the tie offset at 513 moves by 50.
+                ' This is the same temporary swap for the web bolt group. Keep the restore after it,
+                ' or the tie offset further down moves by 50.
                 If m_StrutHolesPitchAlong = 0 Then
                     ChangeRestraintBracketPitchAlong = True
                     m_StrutHolesPitchAlong = 100
@@ -520,7 +520,7 @@ Partial Friend Class ColdRolledEavesTieTypeA
 
                 RestraintBolts.SetHoleTolerance(2, True)
 
-                RestraintBolts.Connect(BoltingParts, 0)
+                RestraintBolts.Connect(BoltingParts, eAssembleLocation.SITE_)
 
                 CreatedObjects.Add(RestraintBolts)
 
@@ -528,17 +528,17 @@ Partial Friend Class ColdRolledEavesTieTypeA
                 RestraintBracketBoltsPosCS = 0
                 ' The fixing bracket has a single tie bolt, so the pitch is 0 and it adds nothing
                 ' to the trim.
-                RestraintBracketBolts = 1 'Only one Bolt_2
+                RestraintBracketBolts = 1 'Only one bolt
 
                 EavesTieSectionName = m_EavesTieSectionName
 
-                TempPoint.setFrom(ConstructPoint3d(m_EB_TIE_POSITION_X * m_EavesTiePosistion, m_EB_FIXING_CLEAT_HOLE_DISTANCE, m_EavesBeamGaugeLine1 + m_EavesBeamGaugeLine2))
-                TempPoint.TransformBy(PurlinAxesCs.Matrix3d)
+                TieStartPoint.setFrom(ConstructPoint3d(m_EB_TIE_POSITION_X * m_EavesTiePosistion, m_EB_FIXING_CLEAT_HOLE_DISTANCE, m_EavesBeamGaugeLine1 + m_EavesBeamGaugeLine2))
+                TieStartPoint.TransformBy(PurlinAxesCs.Matrix3d)
 
                 PurlinAxesCs.TranslateCS(ConstructVector3d(m_EB_TIE_POSITION_X * m_EavesTiePosistion, 0, m_EavesBeamGaugeLine1 + m_EavesBeamGaugeLine2))
 
-                ' The cleat is turned a quarter turn whose direction follows the tie position. 507
-                ' reverses it.
+                ' The cleat is turned a quarter turn whose direction follows the tie position. The
+                ' rotation after the cleat is made reverses it.
                 PurlinAxesCs.RotateCSAroundY(Math.PI / 2 * m_EavesTiePosistion)
 
                 FBCleat = CreateFixingCleat(m_Role_Bolts_TIE, PurlinAxesCs, EavesBeam, 0, True, m_EBBoltsDiameter, CreatedObjects)
@@ -560,14 +560,14 @@ Partial Friend Class ColdRolledEavesTieTypeA
             E.setFrom(ConstructPoint3d((m_StrutHolesPitchAlong / 2 + m_EB_TIE_POSITION_X) * m_EavesTiePosistion, -999999, m_MemberGuageLine1 + m_MemberGuageLine2 * (0.5 - m_StrutPointRefFactor + (m_StrutPointRefFactor * 2))))
             E.TransformBy(MainCS.Matrix3d)
 
-            ASBaseLibrary.GeometryHelpers.IntersectionOfAxisAndBody(E, MainCS.YAxis, EavesPurlin, MainCS.Origin, 0, True, False)
+            ASBaseLibrary.GeometryHelpers.IntersectionOfAxisAndBody(E, MainCS.YAxis, EavesPurlin, MainCS.Origin, eBodyContext.kNormalBody, True, False)
 
             MainCS.RotateCSAroundZ(Math.PI)
             MainCS.RotateCSAroundY(Math.PI / 2 * m_EavesTiePosistion * -1)
             ' The tie end point sits at the fixing cleat hole distance from the cleat origin, in
             ' the rotated main CS.
-            EaveTiePointFrom.setFrom(ConstructPoint3d(0, m_EB_FIXING_CLEAT_HOLE_DISTANCE, 0))
-            EaveTiePointFrom.TransformBy(MainCS.Matrix3d)
+            TieEndPoint.setFrom(ConstructPoint3d(0, m_EB_FIXING_CLEAT_HOLE_DISTANCE, 0))
+            TieEndPoint.TransformBy(MainCS.Matrix3d)
 
             FBCleat = CreateFixingCleat(m_Role_Bolts_TIE, MainCS, EavesPurlin, m_MemberThickness, IsBoltingToTopFB, m_PurlinBoltsDiameter, CreatedObjects)
             FBCleat.IsMainPart = True
@@ -582,9 +582,9 @@ Partial Friend Class ColdRolledEavesTieTypeA
             ' The CS is turned a further quarter turn about Y before it orients the tie beam.
             MainCS.RotateCSAroundY(Math.PI / 2)
 
-            EavesTie = m_Joint.CreateStraightBeam(m_EavesTieTypeNameText, m_EavesTieSectionName, m_Role_EavesTie, TempPoint, EaveTiePointFrom, MainCS)
+            EavesTie = m_Joint.CreateStraightBeam(m_EavesTieTypeNameText, m_EavesTieSectionName, m_Role_EavesTie, TieStartPoint, TieEndPoint, MainCS)
 
-            EavesTie.SetBeamRefAxis(CType(3, eProfRefAxis))
+            EavesTie.SetBeamRefAxis(eProfRefAxis.kMidLeft)
             EavesTie.Material = EavesBraceMaterial
             EavesTie.Coating = EavesBraceCoating
             EavesTie.Denotation = EavesBraceName
@@ -598,7 +598,7 @@ Partial Friend Class ColdRolledEavesTieTypeA
             Dim EaveTieShorteningPlaneVector As New Vector3d
             Dim EaveTieShorteningPlaneCS As New CS3d
 
-            EaveTieShorteningPlaneCS = CType(EavesTie.getSysCSStart, CS3d)
+            EaveTieShorteningPlaneCS = EavesTie.getSysCSStart
 
             EaveTieShorteningPlanePoint.setFrom(EavesTie.StartPoint)
             EaveTieShorteningPlaneVector.setFrom(EaveTieShorteningPlaneCS.XAxis)
@@ -614,7 +614,7 @@ Partial Friend Class ColdRolledEavesTieTypeA
             CreatedObjects.Add(EavesTie.addBeamShortening(eBeamEnd.eStartEnd, EaveTieShorteningPlane))
 
             EaveTieShorteningPlanePoint.setFrom(EavesTie.EndPoint)
-            ' The vector was scaled at 555, so it is normalised again before scaling. The end
+            ' The vector was scaled above, so it is normalised again before scaling. The end
             ' plane keeps the start X axis as its normal, and the negative length pulls the point
             ' back from the end.
             EaveTieShorteningPlaneVector.Normalize()
@@ -629,8 +629,8 @@ Partial Friend Class ColdRolledEavesTieTypeA
             EaveTieShorteningPlaneCS.Origin = EavesTie.StartPoint
             EaveTieShorteningPlaneCS.RotateCSAroundX(Math.PI / 2)
             ' The bolt origin moves half a pitch along the tie, which is 20 for the restraint
-            ' bracket and 0 for the single fixing bolt. This matches the extra start trim added at
-            ' 555.
+            ' bracket and 0 for the single fixing bolt. This matches the extra start trim added
+            ' above.
             EaveTieShorteningPlaneCS.TranslateCS(ConstructVector3d(RestraintBracketBoltsPosCS / 2, 0, 0))
             RestraintBolts = m_Joint.CreateBoltInfinitMid(m_Role_Bolts_TIE, EavesTieBoltsMaterial, EavesTieBoltsType, RestraintBracketBoltsPosCS, 0, RestraintBracketBolts, 1, m_ETBoltsDiameter, EaveTieShorteningPlaneCS)
             RestraintBolts.BoltSet = EavesTieBoltsAssembly
@@ -640,7 +640,7 @@ Partial Friend Class ColdRolledEavesTieTypeA
             ' tie makes the start bolts join the tie to that part.
             CreatedObjectBoltedSet.Add(EavesTie)
 
-            RestraintBolts.Connect(CreatedObjectBoltedSet, 0)
+            RestraintBolts.Connect(CreatedObjectBoltedSet, eAssembleLocation.SITE_)
             CreatedObjects.Add(RestraintBolts)
 
             EaveTieShorteningPlaneCS.Origin = EavesTie.EndPoint
@@ -654,7 +654,7 @@ Partial Friend Class ColdRolledEavesTieTypeA
             CreatedObjectBoltedSet.Add(EavesTie)
             CreatedObjectBoltedSet.Add(FBCleat)
 
-            RestraintBolts.Connect(CreatedObjectBoltedSet, 0)
+            RestraintBolts.Connect(CreatedObjectBoltedSet, eAssembleLocation.SITE_)
             CreatedObjects.Add(RestraintBolts)
 
         End If
