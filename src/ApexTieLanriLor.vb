@@ -333,12 +333,10 @@ Public MustInherit Class ApexTieLanriLor
             ThisJoint.InputObjects = inputObjs
 
         Catch ex As COMException
-            Dim errMsg As String = ""
-            errMsg = ex.Message
             ' Abort and input errors cancel without a message box. Other COM errors are shown
             ' first.
             If ex.ErrorCode <> ASErrorCodes.InputAbortCode AndAlso ex.ErrorCode <> ASErrorCodes.InputErrorCode Then
-                MsgBox(errMsg, MsgBoxStyle.Exclamation, GeneralHelpers.DatabaseUtilities.GetUPSString(MyBase.ApplicationPrompt))
+                MsgBox(ex.Message, MsgBoxStyle.Exclamation, GeneralHelpers.DatabaseUtilities.GetUPSString(MyBase.ApplicationPrompt))
                 Throw New CancelRuleException()
             End If
             Throw New CancelRuleException()

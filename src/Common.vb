@@ -43,7 +43,7 @@ Public Class Common
         '*            Column number of the "member exists" flag (Integer)
         '*************************************************************************'
 
-        Dim strValidation As String = New String("")
+        Dim strValidation As String = ""
         ' Prefix for the epsilon, axis and plane messages only. Section mismatches use message
         ' 83550 alone, formatted with the offending section name.
         Dim strMemberError As String = GeneralHelpers.DatabaseUtilities.GetGUIString(83566) & Environment.NewLine
@@ -56,8 +56,8 @@ Public Class Common
         Dim ReferenceProfile As AstSTEELAUTOMATIONLib.IProfType = ReferenceBeam.getProfType
         ' section characteristics
         Dim iRefEpsilon As Single
-        Dim strRefManificturer As String = New String("")
-        Dim strManificturer As String = New String("")
+        Dim strRefManificturer As String = ""
+        Dim strManificturer As String = ""
 
 
         ' ------------------------------------------------
@@ -99,7 +99,7 @@ Public Class Common
 
             ' cross section 3d system
             Dim BeamCS As New DSCGEOMCOMLib.CS3d
-            BeamCS = DirectCast(ReferenceBeam.getSysCSStart, DSCGEOMCOMLib.CS3d)
+            BeamCS = ReferenceBeam.getSysCSStart
             ' Applied the same way to the reference and to every member, so their coordinate
             ' systems are built alike before comparing.
             GeometryHelpers.SetMirrCS(ReferenceBeam, BeamCS)
@@ -126,17 +126,17 @@ Public Class Common
                 SecSys_Tmp.Origin = GeometryHelpers.CrossSectionCentre(ThisBar, AstSTEELAUTOMATIONLib.eBeamEnd.AST_BEAM_END)
 
                 ' cross section 3d system
-                BeamCS = DirectCast(ThisBar.getSysCSStart, DSCGEOMCOMLib.CS3d)
+                BeamCS = ThisBar.getSysCSStart
                 GeometryHelpers.SetMirrCS(ThisBar, BeamCS)
                 SecSys_Tmp.Matrix3d = BeamCS.Matrix3d
 
                 ' Both strings are reset before each call. Only the third output, the section
                 ' class, is compared.
-                strManificturer = New String("")
-                strRefManificturer = New String("")
+                strManificturer = ""
+                strRefManificturer = ""
                 ThisProfile.getSectionClass(strManificturer, strRefManificturer, strNewSection)
 
-                ' check section name
+                ' check section class
                 If strSectionClass <> strNewSection Then
                     ' Different classes pass only if both are this manufacturer's Zeta or C
                     ' section class. For a manufacturer named "M", "M Zeta Sections" mixed with "M
@@ -213,12 +213,8 @@ Public Class Common
         Dim OriginalPoint As New DSCGEOMCOMLib.Point3d
         OriginalPoint.setFrom(ReferencePoint)
 
-        ' create plane from input parameter
-        Dim TmpPlane As New DSCGEOMCOMLib.plane
-        TmpPlane = SourcePlane
-
         ' convert Origin to coplanar point
-        OriginalPoint.orthoProject(TmpPlane)
+        OriginalPoint.orthoProject(SourcePlane)
 
         ' compare with an arbitrary tolerance = 0.5
         Dim dDelta As Single = 0.5
@@ -262,11 +258,11 @@ Public Class Common
         ' Rotating the start CS half a turn about Y flips its X and Z. This gives the start end
         ' the same outward-negative-X convention as the end CS.
         If SagBarEnd = AstSTEELAUTOMATIONLib.BeamEnd.BeamStart Then
-            AntiSagCS = CType(SagBar.getSysCSStart(), DSCGEOMCOMLib.CS3d)
+            AntiSagCS = SagBar.getSysCSStart()
             ' For the start end, swap the cs origin from the beam start to the end using the x & y directions
             AntiSagCS.RotateCSAroundY(Math.PI)
         Else
-            AntiSagCS = CType(SagBar.getSysCSEnd(), DSCGEOMCOMLib.CS3d)
+            AntiSagCS = SagBar.getSysCSEnd()
         End If
         GeometryHelpers.SetMirrCS(SagBar, AntiSagCS)
         ' Move the cs origin -32 mm in its X direction (ie. 32mm away from the sagbar end)
