@@ -230,8 +230,8 @@ Partial Public Class DiagonalBracesPage
                 SettingOutXRightEdit.Visible = True
                 SettingOutYRightEdit.Visible = True
 
-                ' Need to enable them because RoofAntiSagType1.SetCantileverPurlinTypeProperty
-                ' will disable them.
+                ' Need to enable them because the fixing type or equal setting outs above may
+                ' have disabled them.
                 SettingOutXRightEdit.Enabled = True
                 SettingOutYRightEdit.Enabled = True
 
@@ -244,8 +244,7 @@ Partial Public Class DiagonalBracesPage
                 SettingOutXLeftEdit.Visible = True
                 SettingOutYLeftEdit.Visible = True
 
-                ' Need to enable them because RoofAntiSagType1.SetCantileverPurlinTypeProperty
-                ' will disable them.
+                ' Need to enable them because the fixing type above may have disabled them.
                 SettingOutXLeftEdit.Enabled = True
                 SettingOutYLeftEdit.Enabled = True
 

@@ -193,7 +193,7 @@ Public Class MineliaRoofRestraintSystemPage
 
 	End Sub
 
-	Private Sub RestraintTypeList_SelChange(ByVal sender As Object, ByVal e As System.EventArgs) Handles CladdingTypeTypeList.SelChange
+	Private Sub CladdingTypeTypeList_SelChange(ByVal sender As Object, ByVal e As System.EventArgs) Handles CladdingTypeTypeList.SelChange
 
 		' Update the rule from the control values. 
 
@@ -209,7 +209,7 @@ Public Class MineliaRoofRestraintSystemPage
 
 	End Sub
 
-	Private Sub SagBarStaggerPositionList_SelChange(ByVal sender As Object, ByVal e As System.EventArgs) Handles RestraintStaggerPositionList.SelChange
+	Private Sub RestraintStaggerPositionList_SelChange(ByVal sender As Object, ByVal e As System.EventArgs) Handles RestraintStaggerPositionList.SelChange
 
 		' Update the rule from the control values. 
 
