@@ -1,6 +1,6 @@
 Imports System.IO
 
-''' <summary>The start: the example host run on the README's models, as a user runs it.</summary>
+''' <summary>The example host run on the README's models, as a user runs it.</summary>
 Public Class HostTests
 
     Private Shared Function Host(ByVal ParamArray Args() As String) As String

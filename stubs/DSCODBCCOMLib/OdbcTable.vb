@@ -39,7 +39,7 @@ Namespace DSCODBCCOMLib
             Dim Header As Boolean = True
             For Each Line As String In File.ReadAllLines(FileName)
                 If Line.Trim() = "" OrElse Left(Line.Trim(), 1) = "#" Then Continue For
-                If Not Header Then m_Rows.Add(Line.Split(ChrW(9)).Select(Function(Cell, Column) ParseCell(Cell.Trim(), Column = 0)).ToArray())
+                If Not Header Then m_Rows.Add(Line.Split(ControlChars.Tab).Select(Function(Cell, Column) ParseCell(Cell.Trim(), Column = 0)).ToArray())
                 Header = False
             Next
         End Sub
